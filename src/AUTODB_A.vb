@@ -186,10 +186,10 @@ Public Class AUTODB_A
 
             Dim xDocument As XElement = Nothing
 
-            Dim _BelvevoData As XName = "{}BelvevoData"
-            Dim _DealerId As XName = "{}DealerId"
-            Dim _Name As XName = "{}Name"
-            Dim _UploadTime As XName = "{}UploadTime"
+            Dim _BelvevoData As XName = "BelvevoData"
+            Dim _DealerId As XName = "DealerId"
+            Dim _Name As XName = "Name"
+            Dim _UploadTime As XName = "UploadTime"
 
             ' Root header; the ad elements are appended below it in the order the rows were
             ' processed.
@@ -254,174 +254,6 @@ Public Class AUTODB_A
         End Select
         Return value
     End Function
-
-    '''<summary>
-    ''' FTPs all files for one partner
-    '''</summary>
-    Public Overrides Sub UploadFiles()
-
-        Dim strDirectoryFTPPath As String = m_strFTPServerURL & "/" & "new" & "/"
-        Dim strFileName As String = m_strProvider & "_" & m_strPartnerId & "_" & m_strTodayFilenameFormat
-        ' Uploading under a .tmp name and renaming afterwards means the .zip name appears in new/
-        ' only once the transfer has finished. Expects the archive at the publish folder path plus
-        ' ".zip".
-        m_objFTPClient.Upload(m_strBaseDirectoryPath & ".zip", strDirectoryFTPPath + strFileName & ".tmp")
-        m_objFTPClient.RenameRemoteFile(strDirectoryFTPPath + strFileName & ".tmp", strFileName & ".zip")
-
-    End Sub
-
-#Region "TYPE-CAR"
-
-    ''' <summary>
-    ''' Build the common part of the Head object for each provider.
-    ''' </summary>
-    Private Function BuildHeadObjectCommon(ByVal p_strWebNum As String) As Head
-        Dim objHead As New Head
-
-        With objHead
-            .PARTNER = m_strPartnerId
-            .PROVIDER = m_strProvider
-            .UPLOAD_REFERENCE = m_strPartnerId & "_" & p_strWebNum
-        End With
-
-        Return objHead
-
-    End Function
-
-    ''' <summary>
-    ''' Resizes each picture of the vehicle into the publish folder and returns Nr mapped to file
-    ''' name. It is called with the order number, and it relies on m_strXmlFolderPath having been
-    ''' set by CreateFilesForPartner.
-    ''' </summary>
-    Private Function CreateImagesListAndCopyImages(ByVal p_nBilId As Integer, ByVal p_strWebNum As String) As Dictionary(Of String, String)
-
-        Dim dictionary As New Dictionary(Of String, String)
-        Dim count As Integer = 1
-
-        Dim strSqlBilder As String = "SELECT * FROM Bilder where BruktbilID=" & p_nBilId & " order by Nr ASC"
-        Dim objCommandBilder As New Odbc.OdbcCommand(strSqlBilder, m_objOdbcConnection)
-
-        Dim objReaderBilder As Odbc.OdbcDataReader = objCommandBilder.ExecuteReader()
-
-        While objReaderBilder.Read
-
-            ' File names count from 1 in Nr order, whatever the Nr values are. For example, the
-            ' third picture for order 12345 becomes "12345_3.jpg".
-            Dim strNewImageName As String = p_strWebNum & "_" & count.ToString & ".jpg"
-
-            If Not Directory.Exists(m_strBaseDirectoryPath & "\") Then
-                Directory.CreateDirectory(m_strBaseDirectoryPath & "\")
-            End If
-
-            Dim sourceImagePath As String = UNC_PATH & "\Bilder\Bruktbil\" & objReaderBilder.Item("Filnavn").ToString
-            Dim targetImagePath As String = m_strXmlFolderPath & strNewImageName
-            If File.Exists(sourceImagePath) Then
-                ImageResize(sourceImagePath, targetImagePath)
-            End If
-
-            ' The key is the picture's Nr and becomes the Image Priority attribute, so a repeated
-            ' Nr makes Add throw and fails the ad. The entry is listed even when the source file
-            ' is missing and no resized copy was written.
-            dictionary.Add(objReaderBilder.Item("Nr"), p_strWebNum & "_" & count.ToString & ".jpg")
-
-            count = count + 1
-        End While
-
-        Return dictionary
-
-    End Function
-
-    <System.Diagnostics.DebuggerStepThroughAttribute()> _
-    Private Function CheckAdTypeAUTODB(ByVal p_nBilId As Integer) As String
-
-        Dim value As String
-        Dim strSqlText As String = "SELECT Kjoretoy FROM BilBrukt where ID=" & p_nBilId.ToString
-        Dim objOdbcCommand As New Odbc.OdbcCommand(strSqlText, m_objOdbcConnection)
-        Dim objOdbcReader As Odbc.OdbcDataReader = objOdbcCommand.ExecuteReader()
-        Dim strType As String = ""
-
-        value = ""
-        ' If several rows match, the last one wins; with none, the result stays "".
-        While objOdbcReader.Read
-            strType = objOdbcReader.Item("Kjoretoy").ToString
-
-            Select Case strType
-
-                Case "Personbil"
-                    value = "TYPE-CAR"
-                Case "Varebil"
-                    value = "TYPE-CAR"
-                Case "Kombinertbil"
-                    value = "TYPE-CAR"
-                Case "Minibuss"
-                    value = "TYPE-CAR"
-                Case "Lett lastebil"
-                    value = "TYPE-CAR"
-
-                Case "Båt"
-                    value = "TYPE-BOAT"
-                Case "Påhengsmotor"
-                    value = "TYPE-BOAT-ENGINE"
-
-                Case "Snøscooter"
-                    value = "TYPE-MC"
-                Case "Lett motorsykkel"
-                    value = "TYPE-MC"
-                Case "Motorsykkel"
-                    value = "TYPE-MC"
-                Case "ATV"
-                    value = "TYPE-MC"
-                Case "Moped"
-                    value = "TYPE-MC"
-
-                Case "Buss"
-                    value = "TYPE-TRUCK"
-                Case "Lastebil"
-                    value = "TYPE-TRUCK"
-
-                Case "Campingvogn"
-                    value = "TYPE-CARAVAN"
-                Case "Campingbil"
-                    value = "TYPE-CARAVAN"
-
-                Case Else
-                    'Also cover traktor, henger, span and any other 
-                    'new type in DB not supported yet.
-                    value = "TYPE-CAR"
-
-            End Select
-        End While
-
-        objOdbcReader.Close()
-        objOdbcReader = Nothing
-        objOdbcCommand = Nothing
-
-        Return value
-
-    End Function
-
-    Private Sub WriteXmlToFileCommon(ByVal p_strWebNum As String, ByVal p_strFileType As String, ByVal p_objxDocument As XDocument)
-
-        Dim strXmlFilename As String = Nothing
-        Dim strFileToSave As String = Nothing
-        Dim writer As System.IO.StreamWriter = Nothing
-
-        strXmlFilename = m_strProvider & "_" & m_strPartnerId & "_" & m_strTodayFilenameFormat & "_" & p_strWebNum & "_" & _
-                         p_strFileType & ".xml"
-        writer = Nothing
-
-        If Not Directory.Exists(m_strXmlFolderPath) Then
-            Directory.CreateDirectory(m_strXmlFolderPath)
-        End If
-
-        strFileToSave = "<?xml version=""1.0"" encoding=""iso-8859-1""?>" & Environment.NewLine
-        strFileToSave = strFileToSave & p_objxDocument.ToString()
-        strFileToSave = strFileToSave.Replace("&amp;", "&")
-        My.Computer.FileSystem.WriteAllText(m_strXmlFolderPath & strXmlFilename, strFileToSave, False)
-
-    End Sub
-
-#End Region
 
 #Region "New Car Ad"
 
@@ -639,69 +471,69 @@ Public Class AUTODB_A
         Dim xCar As XElement = Nothing
         With p_objAUTODBCAR
 
-            Dim _Ad As XName = "{}Ad"
-            Dim _ReturnAdId As XName = "{}Id"
-            Dim _Status As XName = "{}Status"
-            Dim _Title As XName = "{}Title"
-            Dim _Category As XName = "{}Category"
-            Dim _Type As XName = "{}Type"
-            Dim _FromDate As XName = "{}FromDate"
-            Dim _ToDate As XName = "{}ToDate"
+            Dim _Ad As XName = "Ad"
+            Dim _ReturnAdId As XName = "Id"
+            Dim _Status As XName = "Status"
+            Dim _Title As XName = "Title"
+            Dim _Category As XName = "Category"
+            Dim _Type As XName = "Type"
+            Dim _FromDate As XName = "FromDate"
+            Dim _ToDate As XName = "ToDate"
 
-            Dim _ObjectLocation As XName = "{}ObjectLocation"
-            Dim _Name As XName = "{}Name"
-            Dim _StreetAddress1 As XName = "{}StreetAddress1"
-            Dim _StreetAddress2 As XName = "{}StreetAddress2"
-            Dim _Country As XName = "{}Country"
-            Dim _PostCode As XName = "{}PostCode"
-            Dim _PostLocation As XName = "{}PostLocation"
+            Dim _ObjectLocation As XName = "ObjectLocation"
+            Dim _Name As XName = "Name"
+            Dim _StreetAddress1 As XName = "StreetAddress1"
+            Dim _StreetAddress2 As XName = "StreetAddress2"
+            Dim _Country As XName = "Country"
+            Dim _PostCode As XName = "PostCode"
+            Dim _PostLocation As XName = "PostLocation"
 
-            Dim _Contacts As XName = "{}Contacts"
-            Dim _Person As XName = "{}Person"
+            Dim _Contacts As XName = "Contacts"
+            Dim _Person As XName = "Person"
             ' Attribute names are case sensitive: Person and Equipment use "priority", while Image
             ' uses "Priority" through _Prio.
-            Dim _Priority As XName = "{}priority"
-            Dim _Email As XName = "{}Email"
-            Dim _Phone As XName = "{}Phone"
-            Dim _Fax As XName = "{}Fax"
-            Dim _Mobile As XName = "{}Mobile"
-            Dim _Web As XName = "{}Web"
+            Dim _Priority As XName = "priority"
+            Dim _Email As XName = "Email"
+            Dim _Phone As XName = "Phone"
+            Dim _Fax As XName = "Fax"
+            Dim _Mobile As XName = "Mobile"
+            Dim _Web As XName = "Web"
 
-            Dim _Car As XName = "{}Car"
-            Dim _Finn_ID As XName = "{}id"
-            Dim _Body As XName = "{}Body"
-            Dim _Make As XName = "{}Make"
-            Dim _Model As XName = "{}Model"
-            Dim _Specification As XName = "{}Specification"
-            Dim _Colour As XName = "{}Colour"
-            Dim _ColourName As XName = "{}ColourName"
-            Dim _Seats As XName = "{}Seats"
-            Dim _Doors As XName = "{}Doors"
-            Dim _Owners As XName = "{}Owners"
-            Dim _EngineHp As XName = "{}EngineHp"
-            Dim _EngineVolume As XName = "{}EngineVolume"
-            Dim _Fuel As XName = "{}Fuel"
-            Dim _Transmission As XName = "{}Transmission"
-            Dim _WheelDrive As XName = "{}WheelDrive"
-            Dim _Weigth As XName = "{}Weight"
-            Dim _YearModel As XName = "{}YearModel"
-            Dim _FirstRegistration As XName = "{}FirstRegistration"
-            Dim _RegNumber As XName = "{}RegNumber"
-            Dim _Milage As XName = "{}Milage"
-            Dim _Price As XName = "{}Price"
-            Dim _RegTax As XName = "{}RegTax"
-            Dim _RegTaxIncluded As XName = "{}RegTaxIncluded"
-            Dim _RoadTaxIncluded As XName = "{}RoadTaxIncluded"
-            Dim _Description As XName = "{}Description"
-            Dim _WarrantyText As XName = "{}WarrantyText"
-            Dim _WarrantyMonths As XName = "{}WarrantyMonths"
-            Dim _WarrantyKilometers As XName = "{}WarrantyKilometers"
-            Dim _Equipment As XName = "{}Equipment"
+            Dim _Car As XName = "Car"
+            Dim _Finn_ID As XName = "id"
+            Dim _Body As XName = "Body"
+            Dim _Make As XName = "Make"
+            Dim _Model As XName = "Model"
+            Dim _Specification As XName = "Specification"
+            Dim _Colour As XName = "Colour"
+            Dim _ColourName As XName = "ColourName"
+            Dim _Seats As XName = "Seats"
+            Dim _Doors As XName = "Doors"
+            Dim _Owners As XName = "Owners"
+            Dim _EngineHp As XName = "EngineHp"
+            Dim _EngineVolume As XName = "EngineVolume"
+            Dim _Fuel As XName = "Fuel"
+            Dim _Transmission As XName = "Transmission"
+            Dim _WheelDrive As XName = "WheelDrive"
+            Dim _Weigth As XName = "Weight"
+            Dim _YearModel As XName = "YearModel"
+            Dim _FirstRegistration As XName = "FirstRegistration"
+            Dim _RegNumber As XName = "RegNumber"
+            Dim _Milage As XName = "Milage"
+            Dim _Price As XName = "Price"
+            Dim _RegTax As XName = "RegTax"
+            Dim _RegTaxIncluded As XName = "RegTaxIncluded"
+            Dim _RoadTaxIncluded As XName = "RoadTaxIncluded"
+            Dim _Description As XName = "Description"
+            Dim _WarrantyText As XName = "WarrantyText"
+            Dim _WarrantyMonths As XName = "WarrantyMonths"
+            Dim _WarrantyKilometers As XName = "WarrantyKilometers"
+            Dim _Equipment As XName = "Equipment"
 
-            Dim _Graphics As XName = "{}Graphics"
-            Dim _Image As XName = "{}Image"
-            Dim _Prio As XName = "{}Priority"
-            Dim _FileName As XName = "{}Reference"
+            Dim _Graphics As XName = "Graphics"
+            Dim _Image As XName = "Image"
+            Dim _Prio As XName = "Priority"
+            Dim _FileName As XName = "Reference"
 
             xCar = Nothing
 
@@ -957,9 +789,9 @@ Public Class AUTODB_A
         Dim xAd As XElement = Nothing
         With p_objAUTODBSTOP
 
-            Dim _Ad As XName = "{}Ad"
-            Dim _ReturnAdId As XName = "{}Id"
-            Dim _Status As XName = "{}Status"
+            Dim _Ad As XName = "Ad"
+            Dim _ReturnAdId As XName = "Id"
+            Dim _Status As XName = "Status"
             xAd = Nothing
 
             xAd = <<%= _Ad %>>
@@ -1036,9 +868,9 @@ Public Class AUTODB_A
 
         With p_objAUTODBSOLD
 
-            Dim _Ad As XName = "{}Ad"
-            Dim _ReturnAdId As XName = "{}Id"
-            Dim _Status As XName = "{}Status"
+            Dim _Ad As XName = "Ad"
+            Dim _ReturnAdId As XName = "Id"
+            Dim _Status As XName = "Status"
             xAd = Nothing
 
             xAd = <<%= _Ad %>>

@@ -1,8 +1,11 @@
 Imports System.Data.Odbc
+Imports System.IO
 
 ''' <summary>
-''' Base for the per-provider ad processors. The three Overridable members are empty here, so
-''' without an override CreateFilesForPartner returns False and the other two do nothing.
+''' Base for the per-provider ad processors. CreateFilesForPartner and ProcessResultFiles are
+''' empty here, so without an override the first returns False and the second does nothing;
+''' UploadFiles sends the zip of the publish folder, and the Protected members below serve the
+''' processors alike.
 ''' </summary>
 Public Class AdProcessorSuper
 
@@ -49,7 +52,96 @@ Public Class AdProcessorSuper
     '* Description:         Uploads all files in a directory to a FTP destination
     '*****************************************************************************************
     Public Overridable Sub UploadFiles()
-        'Use this method in sub classes
+        Dim strDirectoryFTPPath As String = m_strFTPServerURL & "/" & "new" & "/"
+        Dim strFileName As String = m_strProvider & "_" & m_strPartnerId & "_" & m_strTodayFilenameFormat
+        ' Uploading under a .tmp name and renaming afterwards means the .zip name appears in new/
+        ' only once the transfer has finished. Expects the archive at the publish folder path plus
+        ' ".zip".
+        m_objFTPClient.Upload(m_strBaseDirectoryPath & ".zip", strDirectoryFTPPath + strFileName & ".tmp")
+        m_objFTPClient.RenameRemoteFile(strDirectoryFTPPath + strFileName & ".tmp", strFileName & ".zip")
+    End Sub
+
+    '*****************************************************************************************
+    '* Name:                ProcessResultFile
+    '* Description:         Fetches result/<zip name>.result.xml into
+    '*                      WEBIntegrasjon\Process<p_strWhere>\Result\<provider>_<partner>_<stamp>
+    '*                      and records each tracked ad's outcome as AUTODB_A does; without a
+    '*                      result every tracked ad is queued again. For the classes that override
+    '*                      ProcessResultFiles with it (FINN_A, ZETT_A).
+    '*****************************************************************************************
+    Protected Sub ProcessResultFile(ByVal p_strWhere As String)
+        Try
+            Dim strResultFilePath As String = UNC_PATH & "\WEBIntegrasjon\Process" & p_strWhere & "\Result\" & _
+                                              m_strProvider & "_" & m_strPartnerId & "_" & m_strTodayFilenameFormat
+            System.IO.Directory.CreateDirectory(strResultFilePath)
+            Dim strResultFilename As String = m_strProvider & "_" & m_strPartnerId & "_" & m_strTodayFilenameFormat & ".zip.result.xml"
+            Dim bDownloadOK As Boolean = False
+
+            Try
+                ' Only FTP reply codes 226 and 227 with the file in place count; anything else,
+                ' an exception included, queues every tracked ad again.
+                Dim strReturn As String = m_objFTPClient.DownloadFile(strResultFilePath & "\" & strResultFilename, _
+                                                                      m_strFTPServerURL & "result/" & strResultFilename)
+                bDownloadOK = (strReturn = "226" Or strReturn = "227") AndAlso System.IO.File.Exists(strResultFilePath & "\" & strResultFilename)
+            Catch exFTPMissingFile As Exception
+                bDownloadOK = False
+            End Try
+
+            If bDownloadOK Then
+
+                Dim doc As New System.Xml.XmlDocument
+                doc.Load(strResultFilePath & "\" & strResultFilename)
+
+                For Each objWebAdUpdate As Ad In m_trackAds
+                    ' The first Ad whose AdId is the order number; an ad without one is left as
+                    ' it is. A missing ResultStatus or Url throws and is rethrown below.
+                    Dim node As System.Xml.XmlNode = doc.SelectSingleNode("//Ad[AdId = '" & objWebAdUpdate.s_strOrderNum & "']")
+                    If node IsNot Nothing Then
+                        Dim result As String = node("ResultStatus").InnerText
+                        Dim strURL As String = node("Url").InnerText
+                        With objWebAdUpdate
+
+                            ' WARNING counts as success.
+                            If result = "OK" Or result = "WARNING" Then
+                                If .s_bIsNewAd Then
+                                    ResultDBUpdate("NEW-OK", .s_strWebNum, m_dtToday, m_objOdbcConnection)
+                                ElseIf .s_bIsUpdateAd Then
+                                    ResultDBUpdate("UPDATE-OK", .s_strWebNum, m_dtToday, m_objOdbcConnection)
+                                ElseIf .s_bIsStopAd Then
+                                    ResultDBUpdate("STOP-OK", .s_strWebNum, m_dtToday, m_objOdbcConnection)
+                                ElseIf .s_bIsSoldAd Then
+                                    ResultDBUpdate("SALESINFO-OK", .s_strWebNum, m_dtToday, m_objOdbcConnection)
+                                End If
+                                ' New and updated ads store the returned URL.
+                                If .s_bIsNewAd Or .s_bIsUpdateAd Then
+                                    If .s_bUploadImages Then
+                                        ResultDBUpdate("IMAGES-OK", .s_strWebNum, m_dtToday, m_objOdbcConnection)
+                                    End If
+                                    ResultSetURLInDB(strURL, .s_strWebNum, m_objOdbcConnection)
+                                End If
+                            Else
+                                ResultDBUpdate("AD-ERROR", .s_strWebNum, m_dtToday, m_objOdbcConnection)
+                                If .s_bUploadImages Then
+                                    ResultDBUpdate("IMAGES-ERROR", .s_strWebNum, m_dtToday, m_objOdbcConnection)
+                                End If
+                                Log("--------------------Result_ProcessFiles - Error in xml - status :" & result & " in " & strResultFilename)
+                            End If
+
+                        End With
+                    End If
+                Next
+            Else
+
+                Log("--------------------" & p_strWhere & " PROCESS_RESULTFILES: Resultfile " & strResultFilename & " NOT downloaded : set all ads in collection to be processed again")
+                For Each objWebAdUpdate As Ad In m_trackAds
+                    UpdateOneRecordToBeProcessedAgain(objWebAdUpdate.s_strWebNum, objWebAdUpdate.s_bUploadImages, m_objOdbcConnection)
+                Next
+
+            End If
+        Catch ex As Exception
+            Log("--------------------" & p_strWhere & ": PROCESS_RESULTFILES: EXCEPTION CAUGHT", ex)
+            Throw
+        End Try
     End Sub
 
     '*****************************************************************************************
@@ -87,6 +179,159 @@ Public Class AdProcessorSuper
         End If
         Return True
     End Function
+
+#Region "Common for the processors"
+
+    ''' <summary>
+    ''' Build the common part of the Head object for each provider.
+    ''' </summary>
+    Protected Function BuildHeadObjectCommon(ByVal p_strWebNum As String) As IADIFAdHead
+        Dim objHead As New IADIFAdHead
+
+        With objHead
+            .PARTNER = m_strPartnerId
+            .PROVIDER = m_strProvider
+            .UPLOAD_REFERENCE = m_strPartnerId & "_" & p_strWebNum
+        End With
+
+        Return objHead
+
+    End Function
+
+    ''' <summary>
+    ''' Resizes each picture of the vehicle into the publish folder and returns Nr mapped to file
+    ''' name. It is called with the order number, and it relies on m_strXmlFolderPath having been
+    ''' set by CreateFilesForPartner.
+    ''' </summary>
+    Protected Function CreateImagesListAndCopyImages(ByVal p_nBilId As Integer, ByVal p_strWebNum As String) As Dictionary(Of String, String)
+
+        Dim dictionary As New Dictionary(Of String, String)
+        Dim count As Integer = 1
+
+        Dim strSqlBilder As String = "SELECT * FROM Bilder where BruktbilID=" & p_nBilId & " order by Nr ASC"
+        Dim objCommandBilder As New Odbc.OdbcCommand(strSqlBilder, m_objOdbcConnection)
+
+        Dim objReaderBilder As Odbc.OdbcDataReader = objCommandBilder.ExecuteReader()
+
+        While objReaderBilder.Read
+
+            ' File names count from 1 in Nr order, whatever the Nr values are. For example, the
+            ' third picture for order 12345 becomes "12345_3.jpg".
+            Dim strNewImageName As String = p_strWebNum & "_" & count.ToString & ".jpg"
+
+            If Not Directory.Exists(m_strBaseDirectoryPath & "\") Then
+                Directory.CreateDirectory(m_strBaseDirectoryPath & "\")
+            End If
+
+            Dim sourceImagePath As String = UNC_PATH & "\Bilder\Bruktbil\" & objReaderBilder.Item("Filnavn").ToString
+            Dim targetImagePath As String = m_strXmlFolderPath & strNewImageName
+            If File.Exists(sourceImagePath) Then
+                ImageResize(sourceImagePath, targetImagePath)
+            End If
+
+            ' The key is the picture's Nr and becomes the Image Priority attribute, so a repeated
+            ' Nr makes Add throw and fails the ad. The entry is listed even when the source file
+            ' is missing and no resized copy was written.
+            dictionary.Add(objReaderBilder.Item("Nr"), p_strWebNum & "_" & count.ToString & ".jpg")
+
+            count = count + 1
+        End While
+
+        Return dictionary
+
+    End Function
+
+    <System.Diagnostics.DebuggerStepThroughAttribute()> _
+    Protected Function CheckAdTypeAUTODB(ByVal p_nBilId As Integer) As String
+
+        Dim value As String
+        Dim strSqlText As String = "SELECT Kjoretoy FROM BilBrukt where ID=" & p_nBilId.ToString
+        Dim objOdbcCommand As New Odbc.OdbcCommand(strSqlText, m_objOdbcConnection)
+        Dim objOdbcReader As Odbc.OdbcDataReader = objOdbcCommand.ExecuteReader()
+        Dim strType As String = ""
+
+        value = ""
+        ' If several rows match, the last one wins; with none, the result stays "".
+        While objOdbcReader.Read
+            strType = objOdbcReader.Item("Kjoretoy").ToString
+
+            Select Case strType
+
+                Case "Personbil"
+                    value = "TYPE-CAR"
+                Case "Varebil"
+                    value = "TYPE-CAR"
+                Case "Kombinertbil"
+                    value = "TYPE-CAR"
+                Case "Minibuss"
+                    value = "TYPE-CAR"
+                Case "Lett lastebil"
+                    value = "TYPE-CAR"
+
+                Case "Båt"
+                    value = "TYPE-BOAT"
+                Case "Påhengsmotor"
+                    value = "TYPE-BOAT-ENGINE"
+
+                Case "Snøscooter"
+                    value = "TYPE-MC"
+                Case "Lett motorsykkel"
+                    value = "TYPE-MC"
+                Case "Motorsykkel"
+                    value = "TYPE-MC"
+                Case "ATV"
+                    value = "TYPE-MC"
+                Case "Moped"
+                    value = "TYPE-MC"
+
+                Case "Buss"
+                    value = "TYPE-TRUCK"
+                Case "Lastebil"
+                    value = "TYPE-TRUCK"
+
+                Case "Campingvogn"
+                    value = "TYPE-CARAVAN"
+                Case "Campingbil"
+                    value = "TYPE-CARAVAN"
+
+                Case Else
+                    'Also cover traktor, henger, span and any other 
+                    'new type in DB not supported yet.
+                    value = "TYPE-CAR"
+
+            End Select
+        End While
+
+        objOdbcReader.Close()
+        objOdbcReader = Nothing
+        objOdbcCommand = Nothing
+
+        Return value
+
+    End Function
+
+    Protected Sub WriteXmlToFileCommon(ByVal p_strWebNum As String, ByVal p_strFileType As String, ByVal p_objxDocument As XDocument)
+
+        Dim strXmlFilename As String = Nothing
+        Dim strFileToSave As String = Nothing
+        Dim writer As System.IO.StreamWriter = Nothing
+
+        strXmlFilename = m_strProvider & "_" & m_strPartnerId & "_" & m_strTodayFilenameFormat & "_" & p_strWebNum & "_" & _
+                         p_strFileType & ".xml"
+        writer = Nothing
+
+        If Not Directory.Exists(m_strXmlFolderPath) Then
+            Directory.CreateDirectory(m_strXmlFolderPath)
+        End If
+
+        strFileToSave = "<?xml version=""1.0"" encoding=""iso-8859-1""?>" & Environment.NewLine
+        strFileToSave = strFileToSave & p_objxDocument.ToString()
+        strFileToSave = strFileToSave.Replace("&amp;", "&")
+        My.Computer.FileSystem.WriteAllText(m_strXmlFolderPath & strXmlFilename, strFileToSave, False)
+
+    End Sub
+
+#End Region
 
 End Class
 

@@ -11,11 +11,15 @@ Module DECIDE_Form_Service
 
         Dim b_bRes As Boolean = False
 
-        For Each o_svc As System.ServiceProcess.ServiceController In System.ServiceProcess.ServiceController.GetServices()
-            If o_svc.ServiceName = "BradeNor" Then
-                b_bRes = True
-            End If
-        Next
+        ' Without a service control manager (Mono) GetServices throws, and no service is installed.
+        Try
+            For Each o_svc As System.ServiceProcess.ServiceController In System.ServiceProcess.ServiceController.GetServices()
+                If o_svc.ServiceName = "BradeNor" Then
+                    b_bRes = True
+                End If
+            Next
+        Catch ex As NotImplementedException
+        End Try
 
         Return b_bRes
 

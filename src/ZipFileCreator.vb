@@ -67,7 +67,7 @@ Public Class ZipFileCreator
 
             ' Entries keep only the file name, so subfolder paths are lost and every file lands at
             ' the archive root.
-            entry = New ZipEntry(file.FullName.Substring(file.FullName.LastIndexOf("\") + 1))
+            entry = New ZipEntry(file.Name)
             entry.setMethod(ZipEntry.DEFLATED)
 
             zos.putNextEntry(entry)

@@ -1,0 +1,72 @@
+''' <summary>
+''' Job 6 through RUN("AUTODB") as the worker joins it, on the sample dealer and the stand-ins.
+''' </summary>
+Public Class AutodbTests
+
+    Private Function NewRun() As RUN
+        Return New RUN("AUTODBPARTNER1", Utility_CONFIG.AUTODB_DISTINCT_PARTNERIDS("AUTODBPARTNER1"), "AUTODB")
+    End Function
+
+    Private Function WebAd(ByVal p_strColumn As String, ByVal p_intWebAdID As Integer) As Object
+        Return TestEnv.Scalar("SELECT " & p_strColumn & " FROM WebAd WHERE WebAdID=?", p_intWebAdID)
+    End Function
+
+    <Fact>
+    Public Sub Run_PublishesNewUpdateStopAndSold()
+        TestEnv.FreshDealer()
+        Dim objRun As RUN = NewRun()
+        objRun.CreateAndUploadFilesForPartner()
+        Dim strZip As String = TestEnv.WaitForMarketResult("AUTODB")
+        objRun.ProsessResultFilesForPartner()
+
+        Using objZip As Compression.ZipArchive = Compression.ZipFile.OpenRead(strZip)
+            Dim xFeed As XElement = XElement.Load(objZip.Entries.Single(Function(e) e.Name.EndsWith(".xml")).Open())
+            Assert.Equal({"000008|Active", "000010|Active", "000011|Delete", "000012|Sold"},
+                         xFeed.Elements("Ad").Select(Function(a) a.Element("Id").Value.Trim() & "|" & a.Element("Status").Value.Trim()).ToArray())
+            Assert.Equal("000008_1.jpg", xFeed.Elements("Ad").First().Element("Graphics").Elements("Image").First().Attribute("Reference").Value)
+            Using objImage As Drawing.Image = Drawing.Image.FromStream(objZip.GetEntry("000008_1.jpg").Open())
+                Assert.True(objImage.Width <= 800 AndAlso objImage.Height <= 600)
+            End Using
+        End Using
+
+        Assert.IsType(Of DateTime)(WebAd("PublisertDato", 8))
+        Assert.Equal("http://www.autodb.example/ad/000008", WebAd("Url", 8))
+        Assert.IsType(Of DateTime)(WebAd("BilderOppdatertDato", 8))
+        Assert.True(CDate(WebAd("AnnonseOppdatertDato", 10)) > #1/1/2026#)
+        Assert.IsType(Of DateTime)(WebAd("StoppetDato", 11))
+        Assert.IsType(Of DateTime)(WebAd("StoppetDato", 12))
+        Assert.Equal(DBNull.Value, WebAd("PublisertDato", 9))
+        Assert.Equal(0L, CLng(TestEnv.Scalar("SELECT COUNT(*) FROM WebAd WHERE AnnonseHvor=? AND TilProsess=1", "AUTODB")))
+    End Sub
+
+    <Fact>
+    Public Sub Run_ErrorResultMarksTheAdFailed()
+        TestEnv.FreshDealer()
+        TestEnv.Exec("UPDATE BilBrukt SET Merke=? WHERE ID=1", "")
+        Dim objRun As RUN = NewRun()
+        objRun.CreateAndUploadFilesForPartner()
+        TestEnv.WaitForMarketResult("AUTODB")
+        objRun.ProsessResultFilesForPartner()
+
+        Assert.IsType(Of DateTime)(WebAd("AnnonseFeiletDato", 8))
+        Assert.IsType(Of DateTime)(WebAd("BilderFeiletDato", 8))
+        Assert.Equal(DBNull.Value, WebAd("PublisertDato", 8))
+    End Sub
+
+    <Fact>
+    Public Sub Run_WithoutResultFileQueuesTheAdsAgain()
+        TestEnv.FreshDealer()
+        Dim objRun As RUN = NewRun()
+        objRun.CreateAndUploadFilesForPartner()
+        TestEnv.WaitForMarketResult("AUTODB")
+        For Each strFile As String In Directory.GetFiles(Path.Combine(TestEnv.RunFolder, "ftp", "AUTODB", "result"))
+            File.Delete(strFile)
+        Next
+        objRun.ProsessResultFilesForPartner()
+
+        Assert.Equal(4L, CLng(TestEnv.Scalar("SELECT COUNT(*) FROM WebAd WHERE AnnonseHvor=? AND TilProsess=1", "AUTODB")))
+        Assert.Equal("True", WebAd("BilderEndret", 8).ToString())
+        Assert.Equal(DBNull.Value, WebAd("PublisertDato", 8))
+    End Sub
+
+End Class

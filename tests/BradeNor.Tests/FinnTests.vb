@@ -1,0 +1,88 @@
+''' <summary>
+''' Job 7 through RUN("FINN") as the worker joins it, on the sample dealer and the stand-ins.
+''' </summary>
+Public Class FinnTests
+
+    Private Function NewRun() As RUN
+        Return New RUN("FINNPARTNER1", Utility_CONFIG.FINN_DISTINCT_PARTNERIDS("FINNPARTNER1"), "FINN")
+    End Function
+
+    Private Function WebAd(ByVal p_strColumn As String, ByVal p_intWebAdID As Integer) As Object
+        Return TestEnv.Scalar("SELECT " & p_strColumn & " FROM WebAd WHERE WebAdID=?", p_intWebAdID)
+    End Function
+
+    <Fact>
+    Public Sub Run_PublishesNewUpdateStopAndSold()
+        TestEnv.FreshDealer()
+        Dim objRun As RUN = NewRun()
+        objRun.CreateAndUploadFilesForPartner()
+        Dim strZip As String = TestEnv.WaitForMarketResult("FINN")
+        objRun.ProsessResultFilesForPartner()
+
+        Using objZip As Compression.ZipArchive = Compression.ZipFile.OpenRead(strZip)
+            ' One file per ad and kind; the caravan (WebAd 4) is not taken, the update (5) has no
+            ' pictures.
+            Assert.Equal({"000001_CAR", "000001_MMO", "000002_MC", "000002_MMO", "000003_BOAT", "000003_MMO",
+                          "000005_CAR", "000006_STOP", "000007_SALESINFO"},
+                         objZip.Entries.Where(Function(e) e.Name.EndsWith(".xml")).Select(Function(e) String.Join("_", e.Name.Replace(".xml", "").Split("_"c).Skip(3))).OrderBy(Function(s) s).ToArray())
+            Dim xCar As XElement = XElement.Load(objZip.Entries.Single(Function(e) e.Name.EndsWith("000001_CAR.xml")).Open())
+            Assert.Equal("FINNPARTNER1_000001", xCar.Element("ADHEAD").Element("UPLOAD_REFERENCE").Value)
+            Assert.Equal({"skoda", "octavia", "224500", "no"},
+                         {xCar.Element("CAR").Element("MAKE").Value, xCar.Element("CAR").Element("MODEL").Value,
+                          xCar.Element("CAR").Element("TOTAL").Value, xCar.Element("CAR").Attribute("MOTOR_PRICE_REGISTRATIONTAX_INCLUDED").Value})
+            Dim xMC As XElement = XElement.Load(objZip.Entries.Single(Function(e) e.Name.EndsWith("000002_MC.xml")).Open())
+            Assert.Equal("no", xMC.Element("MC").Element("MOTOR_PRICE").Attribute("REGISTRATIONTAX_INCLUDED").Value)
+            Dim xMMO As XElement = XElement.Load(objZip.Entries.Single(Function(e) e.Name.EndsWith("000001_MMO.xml")).Open())
+            Assert.Equal("INSERT", xMMO.Element("MMO").Attribute("OVERWRITE_MMO_MODUS").Value)
+            Assert.Equal({"000001_1.jpg", "000001_2.jpg"}, xMMO.Descendants("MO").Select(Function(x) x.Value).ToArray())
+            Using objImage As Drawing.Image = Drawing.Image.FromStream(objZip.GetEntry("000001_1.jpg").Open())
+                Assert.True(objImage.Width <= 800 AndAlso objImage.Height <= 600)
+            End Using
+        End Using
+
+        For Each intWebAdID As Integer In {1, 2, 3}
+            Assert.IsType(Of DateTime)(WebAd("PublisertDato", intWebAdID))
+            Assert.IsType(Of DateTime)(WebAd("BilderOppdatertDato", intWebAdID))
+            Assert.Equal("http://www.finn.example/ad/00000" & intWebAdID, WebAd("Url", intWebAdID))
+        Next
+        Assert.True(CDate(WebAd("AnnonseOppdatertDato", 5)) > #1/1/2026#)
+        Assert.IsType(Of DateTime)(WebAd("StoppetDato", 6))
+        Assert.IsType(Of DateTime)(WebAd("StoppetDato", 7))
+        Assert.Equal(DBNull.Value, WebAd("PublisertDato", 4))
+        Assert.Equal(0L, CLng(TestEnv.Scalar("SELECT COUNT(*) FROM WebAd WHERE AnnonseHvor=? AND TilProsess=1", "FINN")))
+    End Sub
+
+    <Fact>
+    Public Sub Run_ErrorResultMarksTheAdFailed()
+        TestEnv.FreshDealer()
+        ' A make that the legal values do not know leaves MAKE and MODEL empty.
+        TestEnv.Exec("UPDATE BilBrukt SET Merke=? WHERE ID=1", "Ukjent")
+        Dim objRun As RUN = NewRun()
+        objRun.CreateAndUploadFilesForPartner()
+        TestEnv.WaitForMarketResult("FINN")
+        objRun.ProsessResultFilesForPartner()
+
+        Assert.IsType(Of DateTime)(WebAd("AnnonseFeiletDato", 1))
+        Assert.IsType(Of DateTime)(WebAd("BilderFeiletDato", 1))
+        Assert.Equal(DBNull.Value, WebAd("PublisertDato", 1))
+    End Sub
+
+    <Fact>
+    Public Sub Run_WithoutResultFileQueuesTheAdsAgain()
+        TestEnv.FreshDealer()
+        Dim objRun As RUN = NewRun()
+        objRun.CreateAndUploadFilesForPartner()
+        TestEnv.WaitForMarketResult("FINN")
+        For Each strFile As String In Directory.GetFiles(Path.Combine(TestEnv.RunFolder, "ftp", "FINN", "result"))
+            File.Delete(strFile)
+        Next
+        objRun.ProsessResultFilesForPartner()
+
+        ' Every ad that was sent (all but the caravan), with its pictures flag kept.
+        Assert.Equal(6L, CLng(TestEnv.Scalar("SELECT COUNT(*) FROM WebAd WHERE AnnonseHvor=? AND TilProsess=1", "FINN")))
+        Assert.Equal("True", WebAd("BilderEndret", 1).ToString())
+        Assert.Equal("False", WebAd("BilderEndret", 5).ToString())
+        Assert.Equal(DBNull.Value, WebAd("PublisertDato", 1))
+    End Sub
+
+End Class
