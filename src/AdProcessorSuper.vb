@@ -1,5 +1,4 @@
 Imports System.Data.Odbc
-Imports System.IO
 
 ''' <summary>
 ''' Base for the per-provider ad processors. CreateFilesForPartner and ProcessResultFiles are
@@ -65,74 +64,123 @@ Public Class AdProcessorSuper
     '* Name:                ProcessResultFile
     '* Description:         Fetches result/<zip name>.result.xml into
     '*                      WEBIntegrasjon\Process<p_strWhere>\Result\<provider>_<partner>_<stamp>
-    '*                      and records each tracked ad's outcome as AUTODB_A does; without a
-    '*                      result every tracked ad is queued again. For the classes that override
-    '*                      ProcessResultFiles with it (FINN_A, ZETT_A).
+    '*                      and records each tracked ad's outcome; without a result every tracked
+    '*                      ad is queued again. The processors' ProcessResultFiles call it.
     '*****************************************************************************************
     Protected Sub ProcessResultFile(ByVal p_strWhere As String)
         Try
             Dim strResultFilePath As String = UNC_PATH & "\WEBIntegrasjon\Process" & p_strWhere & "\Result\" & _
                                               m_strProvider & "_" & m_strPartnerId & "_" & m_strTodayFilenameFormat
-            System.IO.Directory.CreateDirectory(strResultFilePath)
+            If Not Directory.Exists(strResultFilePath) Then
+                Directory.CreateDirectory(strResultFilePath)
+            End If
+
+            ' The name is the uploaded .zip name plus ".zip.result.xml", built from the same
+            ' stamp.
             Dim strResultFilename As String = m_strProvider & "_" & m_strPartnerId & "_" & m_strTodayFilenameFormat & ".zip.result.xml"
             Dim bDownloadOK As Boolean = False
+            Dim strReturn As String = ""
 
             Try
-                ' Only FTP reply codes 226 and 227 with the file in place count; anything else,
-                ' an exception included, queues every tracked ad again.
-                Dim strReturn As String = m_objFTPClient.DownloadFile(strResultFilePath & "\" & strResultFilename, _
-                                                                      m_strFTPServerURL & "result/" & strResultFilename)
-                bDownloadOK = (strReturn = "226" Or strReturn = "227") AndAlso System.IO.File.Exists(strResultFilePath & "\" & strResultFilename)
+                ' The configured server URL is joined directly to "result/", while UploadFiles
+                ' inserts the "/" itself.
+                strReturn = m_objFTPClient.DownloadFile(CType(strResultFilePath & "\" & strResultFilename, String), _
+                                                        m_strFTPServerURL & "result/" & strResultFilename)
+                ' Only FTP reply codes 226 and 227 count, and the local file must also exist.
+                ' Anything else, including an exception, sends every tracked ad back for
+                ' processing.
+                If strReturn = "226" Or strReturn = "227" Then
+                    If File.Exists(strResultFilePath & "\" & strResultFilename) Then
+                        bDownloadOK = True
+                    Else
+                        bDownloadOK = False
+                    End If
+                Else
+                    bDownloadOK = False
+                End If
             Catch exFTPMissingFile As Exception
                 bDownloadOK = False
             End Try
 
             If bDownloadOK Then
 
-                Dim doc As New System.Xml.XmlDocument
+                Dim doc As New XmlDocument
                 doc.Load(strResultFilePath & "\" & strResultFilename)
 
+                Dim root As XmlElement = doc.DocumentElement()
+                Dim strOrderNum As String
+                Dim xmlNodeList As XmlNodeList
                 For Each objWebAdUpdate As Ad In m_trackAds
-                    ' The first Ad whose AdId is the order number; an ad without one is left as
-                    ' it is. A missing ResultStatus or Url throws and is rethrown below.
-                    Dim node As System.Xml.XmlNode = doc.SelectSingleNode("//Ad[AdId = '" & objWebAdUpdate.s_strOrderNum & "']")
-                    If node IsNot Nothing Then
-                        Dim result As String = node("ResultStatus").InnerText
-                        Dim strURL As String = node("Url").InnerText
-                        With objWebAdUpdate
+                    strOrderNum = objWebAdUpdate.s_strOrderNum
+                    ' Only the first Ad whose AdId child equals the order number is read. A
+                    ' tracked ad with no match in the result gets no status update and is not
+                    ' queued again.
+                    xmlNodeList = root.SelectNodes("//Ad[AdId = '" & strOrderNum & "']")
+                    If xmlNodeList.Count Then
 
-                            ' WARNING counts as success.
-                            If result = "OK" Or result = "WARNING" Then
-                                If .s_bIsNewAd Then
-                                    ResultDBUpdate("NEW-OK", .s_strWebNum, m_dtToday, m_objOdbcConnection)
-                                ElseIf .s_bIsUpdateAd Then
-                                    ResultDBUpdate("UPDATE-OK", .s_strWebNum, m_dtToday, m_objOdbcConnection)
-                                ElseIf .s_bIsStopAd Then
-                                    ResultDBUpdate("STOP-OK", .s_strWebNum, m_dtToday, m_objOdbcConnection)
-                                ElseIf .s_bIsSoldAd Then
-                                    ResultDBUpdate("SALESINFO-OK", .s_strWebNum, m_dtToday, m_objOdbcConnection)
+                        Dim node As XmlNode
+                        node = xmlNodeList.Item(0)
+
+                        Dim byteArr() As Byte = System.Text.ASCIIEncoding.ASCII.GetBytes(node.OuterXml)
+                        Dim ms As New System.IO.MemoryStream(byteArr)
+                        Dim xmlReader As XmlReader = XmlTextReader.Create(ms)
+                        Dim dataSet As New System.Data.DataSet
+                        dataSet.ReadXml(xmlReader)
+                        ' The node is reloaded on its own into a DataSet so ResultStatus and Url
+                        ' can be read as columns. If either element is missing the lookup throws,
+                        ' the outer handler logs and rethrows, and ads later in the list are left
+                        ' unrecorded.
+                        Dim foundRow() As DataRow = dataSet.Tables("Ad").Select
+
+                        Dim result As String = foundRow(0).Item("ResultStatus")
+                        Dim strURL As String = foundRow(0).Item("Url")
+
+                        ' WARNING counts as success. Any other status marks the ad AD-ERROR, and
+                        ' also IMAGES-ERROR when pictures were sent.
+                        If result = "OK" Or result = "WARNING" Then
+                            If objWebAdUpdate.s_bIsNewAd Then
+
+                                ' New and updated ads store the returned URL; stop and sold only
+                                ' record a status.
+                                ResultDBUpdate("NEW-OK", objWebAdUpdate.s_strWebNum, m_dtToday, m_objOdbcConnection)
+                                If objWebAdUpdate.s_bUploadImages Then
+                                    ResultDBUpdate("IMAGES-OK", objWebAdUpdate.s_strWebNum, m_dtToday, m_objOdbcConnection)
                                 End If
-                                ' New and updated ads store the returned URL.
-                                If .s_bIsNewAd Or .s_bIsUpdateAd Then
-                                    If .s_bUploadImages Then
-                                        ResultDBUpdate("IMAGES-OK", .s_strWebNum, m_dtToday, m_objOdbcConnection)
-                                    End If
-                                    ResultSetURLInDB(strURL, .s_strWebNum, m_objOdbcConnection)
+                                ResultSetURLInDB(strURL, objWebAdUpdate.s_strWebNum, m_objOdbcConnection)
+
+                            ElseIf objWebAdUpdate.s_bIsUpdateAd Then
+
+                                ResultDBUpdate("UPDATE-OK", objWebAdUpdate.s_strWebNum, m_dtToday, m_objOdbcConnection)
+                                If objWebAdUpdate.s_bUploadImages Then
+                                    ResultDBUpdate("IMAGES-OK", objWebAdUpdate.s_strWebNum, m_dtToday, m_objOdbcConnection)
                                 End If
-                            Else
-                                ResultDBUpdate("AD-ERROR", .s_strWebNum, m_dtToday, m_objOdbcConnection)
-                                If .s_bUploadImages Then
-                                    ResultDBUpdate("IMAGES-ERROR", .s_strWebNum, m_dtToday, m_objOdbcConnection)
-                                End If
-                                Log("--------------------Result_ProcessFiles - Error in xml - status :" & result & " in " & strResultFilename)
+                                ResultSetURLInDB(strURL, objWebAdUpdate.s_strWebNum, m_objOdbcConnection)
+
+                            ElseIf objWebAdUpdate.s_bIsStopAd Then
+
+                                ResultDBUpdate("STOP-OK", objWebAdUpdate.s_strWebNum, m_dtToday, m_objOdbcConnection)
+
+                            ElseIf objWebAdUpdate.s_bIsSoldAd Then
+
+                                ResultDBUpdate("SALESINFO-OK", objWebAdUpdate.s_strWebNum, m_dtToday, m_objOdbcConnection)
+
                             End If
 
-                        End With
+                        Else
+                            ResultDBUpdate("AD-ERROR", objWebAdUpdate.s_strWebNum, m_dtToday, m_objOdbcConnection)
+                            If objWebAdUpdate.s_bUploadImages Then
+                                ResultDBUpdate("IMAGES-ERROR", objWebAdUpdate.s_strWebNum, m_dtToday, m_objOdbcConnection)
+                            End If
+                            Log("--------------------Result_ProcessFiles - Error in xml - status :" & result & " in " & strResultFilename)
+                        End If
                     End If
                 Next
             Else
 
                 Log("--------------------" & p_strWhere & " PROCESS_RESULTFILES: Resultfile " & strResultFilename & " NOT downloaded : set all ads in collection to be processed again")
+
+                ' Every ad sent in this run is queued again with its images flag kept, so the next
+                ' run rebuilds them all.
                 For Each objWebAdUpdate As Ad In m_trackAds
                     UpdateOneRecordToBeProcessedAgain(objWebAdUpdate.s_strWebNum, objWebAdUpdate.s_bUploadImages, m_objOdbcConnection)
                 Next
@@ -140,8 +188,11 @@ Public Class AdProcessorSuper
             End If
         Catch ex As Exception
             Log("--------------------" & p_strWhere & ": PROCESS_RESULTFILES: EXCEPTION CAUGHT", ex)
+            ' Rethrown after logging so the caller sees the failure; ads not yet handled keep
+            ' their current state.
             Throw
         End Try
+
     End Sub
 
     '*****************************************************************************************

@@ -5,10 +5,6 @@
 ' - the import side of AUTODB, FINN and ZETT: it reads each zip that appears in a marketplace's FTP
 '   folder new/, writes result/<zip name>.result.xml and moves the zip to done/.
 ' Runs until killed. Argument: the stubs folder. Environment: BRADENOR_RUN.
-Imports System.IO
-Imports System.IO.Compression
-Imports System.Net
-Imports System.Text.RegularExpressions
 
 Module StandIns
 

@@ -42,7 +42,7 @@ Public Class AutodbTests
     <Fact>
     Public Sub Run_ErrorResultMarksTheAdFailed()
         TestEnv.FreshDealer()
-        TestEnv.Exec("UPDATE BilBrukt SET Merke=? WHERE ID=1", "")
+        TestEnv.Exec("UPDATE BilBrukt SET Merke=? WHERE ID=?", "", 1)
         Dim objRun As RUN = NewRun()
         objRun.CreateAndUploadFilesForPartner()
         TestEnv.WaitForMarketResult("AUTODB")

@@ -73,9 +73,9 @@ Public Class ConfigTests
         Assert.False(Utility_CONFIG.FINN_USE_DEPARTMENTS)
         Assert.Equal({"NO_DEPARTMENTS"}, Utility_CONFIG.FINN_DISTINCT_PARTNERIDS("FINNPARTNER1").ToArray())
 
-        TestEnv.Exec("UPDATE CarWEBAvd SET FinnPartnerID=? WHERE Nr=1", "P1")
-        TestEnv.Exec("UPDATE CarWEBAvd SET FinnPartnerID=? WHERE Nr=2", "P2")
-        TestEnv.Exec("INSERT INTO CarWEBAvd (Nr, FinnPartnerID) VALUES (3, ?)", "P1")
+        TestEnv.Exec("UPDATE CarWEBAvd SET FinnPartnerID=? WHERE Nr=?", "P1", 1)
+        TestEnv.Exec("UPDATE CarWEBAvd SET FinnPartnerID=? WHERE Nr=?", "P2", 2)
+        TestEnv.Exec("INSERT INTO CarWEBAvd (Nr, FinnPartnerID) VALUES (?, ?)", 3, "P1")
         Utility_CONFIG.Refresh()
 
         Assert.True(Utility_CONFIG.FINN_USE_DEPARTMENTS)

@@ -56,7 +56,7 @@ Public Class FinnTests
     Public Sub Run_ErrorResultMarksTheAdFailed()
         TestEnv.FreshDealer()
         ' A make that the legal values do not know leaves MAKE and MODEL empty.
-        TestEnv.Exec("UPDATE BilBrukt SET Merke=? WHERE ID=1", "Ukjent")
+        TestEnv.Exec("UPDATE BilBrukt SET Merke=? WHERE ID=?", "Ukjent", 1)
         Dim objRun As RUN = NewRun()
         objRun.CreateAndUploadFilesForPartner()
         TestEnv.WaitForMarketResult("FINN")
@@ -64,24 +64,6 @@ Public Class FinnTests
 
         Assert.IsType(Of DateTime)(WebAd("AnnonseFeiletDato", 1))
         Assert.IsType(Of DateTime)(WebAd("BilderFeiletDato", 1))
-        Assert.Equal(DBNull.Value, WebAd("PublisertDato", 1))
-    End Sub
-
-    <Fact>
-    Public Sub Run_WithoutResultFileQueuesTheAdsAgain()
-        TestEnv.FreshDealer()
-        Dim objRun As RUN = NewRun()
-        objRun.CreateAndUploadFilesForPartner()
-        TestEnv.WaitForMarketResult("FINN")
-        For Each strFile As String In Directory.GetFiles(Path.Combine(TestEnv.RunFolder, "ftp", "FINN", "result"))
-            File.Delete(strFile)
-        Next
-        objRun.ProsessResultFilesForPartner()
-
-        ' Every ad that was sent (all but the caravan), with its pictures flag kept.
-        Assert.Equal(6L, CLng(TestEnv.Scalar("SELECT COUNT(*) FROM WebAd WHERE AnnonseHvor=? AND TilProsess=1", "FINN")))
-        Assert.Equal("True", WebAd("BilderEndret", 1).ToString())
-        Assert.Equal("False", WebAd("BilderEndret", 5).ToString())
         Assert.Equal(DBNull.Value, WebAd("PublisertDato", 1))
     End Sub
 

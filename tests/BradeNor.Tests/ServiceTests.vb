@@ -74,8 +74,8 @@ Public Class ServiceTests
         Assert.True(Now.Subtract(CDate(TestEnv.Scalar("SELECT TS FROM WebAdEvents WHERE SYSTEM=? AND TYPE=?", "SERVICE", "ServiceLastRun"))).TotalMinutes < 5)
         Assert.Single(Directory.GetFiles(Path.Combine(TestEnv.RunFolder, "ftp", "ZETT", "done"), "*.zip"))
         Assert.Empty(Directory.GetFiles(Path.Combine(TestEnv.RunFolder, "ftp", "AUTODB", "done")))
-        Assert.IsType(Of DateTime)(TestEnv.Scalar("SELECT PublisertDato FROM WebAd WHERE WebAdID=13"))
-        Assert.Equal(DBNull.Value, TestEnv.Scalar("SELECT PublisertDato FROM WebAd WHERE WebAdID=1"))
+        Assert.IsType(Of DateTime)(TestEnv.Scalar("SELECT PublisertDato FROM WebAd WHERE WebAdID=?", 13))
+        Assert.Equal(DBNull.Value, TestEnv.Scalar("SELECT PublisertDato FROM WebAd WHERE WebAdID=?", 1))
     End Sub
 
     ''' <summary>

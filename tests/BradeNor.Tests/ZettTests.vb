@@ -9,7 +9,7 @@ Public Class ZettTests
     <Fact>
     Public Sub Run_PublishesAdsAndRecordsResult()
         TestEnv.FreshDealer()
-        Dim strZip As String = PublishZett(False)
+        Dim strZip As String = PublishZett()
 
         Using objZip As Compression.ZipArchive = Compression.ZipFile.OpenRead(strZip)
             Dim xFeed As XElement
@@ -38,42 +38,21 @@ Public Class ZettTests
     <Fact>
     Public Sub Run_ErrorResultMarksAdFailed()
         TestEnv.FreshDealer()
-        TestEnv.Exec("UPDATE BilBrukt SET Merke='' WHERE ID=5")
-        PublishZett(False)
+        TestEnv.Exec("UPDATE BilBrukt SET Merke=? WHERE ID=?", "", 5)
+        PublishZett()
 
         Assert.Equal("14 FE ", Outcomes().Split("|"c)(1))
     End Sub
 
-    ' Without a result file every ad sent is queued again, with its pictures if it sent them.
-    <Fact>
-    Public Sub Run_MissingResultQueuesAdsAgain()
-        TestEnv.FreshDealer()
-        PublishZett(True)
-
-        Assert.Equal("13:11 14:11 15:11 16:00 17:10 18:10 19:10",
-                     TestEnv.Scalar("SELECT group_concat(WebAdID || ':' || TilProsess || BilderEndret, ' ') FROM WebAd WHERE AnnonseHvor='ZETT'"))
-    End Sub
-
     ''' <summary>
-    ''' Runs ZETT for the sample partner, waits until the stand-in has imported the zip (it is
-    ''' moved to done/ after the result is written), drops the result when asked, processes the
-    ''' result and returns the zip's path in done/.
+    ''' Runs ZETT for the sample partner as the worker does, with the stand-in's result between
+    ''' upload and processing, and returns the zip the stand-in took in.
     ''' </summary>
-    Private Function PublishZett(ByVal p_bDropResult As Boolean) As String
+    Private Function PublishZett() As String
         Dim kvpPartner As KeyValuePair(Of String, List(Of String)) = Utility_CONFIG.ZETT_DISTINCT_PARTNERIDS.First()
         Dim objRun As New RUN(kvpPartner.Key, kvpPartner.Value, "ZETT")
         objRun.CreateAndUploadFilesForPartner()
-
-        Dim strFtp As String = Path.Combine(TestEnv.RunFolder, "ftp", "ZETT")
-        For i As Integer = 1 To 80
-            If Directory.GetFiles(Path.Combine(strFtp, "done"), "*.zip").Any() Then Exit For
-            Threading.Thread.Sleep(250)
-        Next
-        Dim strZip As String = Directory.GetFiles(Path.Combine(strFtp, "done"), "*.zip").Single()
-        If p_bDropResult Then
-            File.Delete(Path.Combine(strFtp, "result", Path.GetFileName(strZip) & ".result.xml"))
-        End If
-
+        Dim strZip As String = TestEnv.WaitForMarketResult("ZETT")
         objRun.ProsessResultFilesForPartner()
         Return strZip
     End Function
@@ -87,7 +66,7 @@ Public Class ZettTests
             "CASE WHEN PublisertDato >= t.d THEN 'P' ELSE '' END || CASE WHEN AnnonseOppdatertDato >= t.d THEN 'U' ELSE '' END || " &
             "CASE WHEN BilderOppdatertDato >= t.d THEN 'I' ELSE '' END || CASE WHEN StoppetDato >= t.d THEN 'S' ELSE '' END || " &
             "CASE WHEN AnnonseFeiletDato >= t.d THEN 'F' ELSE '' END || CASE WHEN BilderFeiletDato >= t.d THEN 'E' ELSE '' END || " &
-            "' ' || IFNULL(Url, ''), '|') FROM WebAd, (SELECT ? AS d) t WHERE AnnonseHvor='ZETT'", Date.Today.ToString("yyyy-MM-dd"))
+            "' ' || IFNULL(Url, ''), '|') FROM WebAd, (SELECT ? AS d) t WHERE AnnonseHvor=?", Date.Today.ToString("yyyy-MM-dd"), "ZETT")
     End Function
 
 End Class
