@@ -19,51 +19,8 @@ Public Class AUTODB_A
 
     Public Sub New(ByVal p_strParnerId As String, ByVal p_listPartnerNr As List(Of String))
 
-        m_strProvider = "BELVEVO-AUTODB"
-        m_strPartnerId = p_strParnerId.ToUpper()
-        m_listPartnerNr = p_listPartnerNr
-
-        'FTP
-        Dim strUserTest As String = "adftpuser"
-        Dim strPasswordTest As String = "<FTP_PASSWORD_TEST>"
-        Dim strUserProd As String = "adftpuser"
-        Dim strPasswordProd As String = "<FTP_PASSWORD_PROD>"
-        ' Only the exact strings "True" and "TRUE" select production. Any other value, such as
-        ' "true", uses the test account and test URL.
-        If CONFIG("AUTODB.PRODUKSJON") = "True" Or CONFIG("AUTODB.PRODUKSJON") = "TRUE" Then
-            'Production
-            m_objFTPClient = New FTPClient(strUserProd, strPasswordProd)
-            m_strFTPServerURL = CONFIG("AUTODB.FTP_URL_PROD")
-        Else
-            'Test
-            m_objFTPClient = New FTPClient(strUserTest, strPasswordTest)
-            m_strFTPServerURL = CONFIG("AUTODB.FTP_URL_TEST")
-        End If
-
-        m_dtToday = DateTime.Now()
-        ' Computed once here so that the publish folder, feed file, upload name and result name of
-        ' a run all share one stamp. ProcessResultFiles therefore looks only for the result of
-        ' this instance's own upload.
-        m_strTodayFilenameFormat = AddZeroIfNeeded(m_dtToday.Day()) & "-" & _
-                                   AddZeroIfNeeded(m_dtToday.Month()) & "-" & _
-                                   m_dtToday.Year().ToString & "-" & _
-                                   AddZeroIfNeeded(m_dtToday.Hour()) & _
-                                   AddZeroIfNeeded(m_dtToday.Minute())
-
-        ' The publish folder is named provider_partner_stamp, and the feed inside uses the same
-        ' name with ".xml".
-        m_strBaseDirectoryPath = UNC_PATH & "\WEBIntegrasjon\ProcessAUTODB\Publish\" & _
-                                 m_strProvider & "_" & _
-                                 m_strPartnerId & "_" & _
-                                 m_strTodayFilenameFormat
-
-        ' m_trackAds holds one entry per element in m_xmlElements, each with exactly one of the
-        ' new, update, stop or sold flags set. The result pass walks this list.
-        m_trackAds = New List(Of Ad)
+        MyBase.New("AUTODB", "adftpuser", p_strParnerId, p_listPartnerNr)
         m_xmlElements = New List(Of XElement)
-
-        ' The connection opened here is used by every query in the class.
-        OpenDBConnection()
 
     End Sub
 

@@ -20,6 +20,60 @@ Public Class AdProcessorSuper
     Protected m_strProvider As String
     Protected m_strFTPServerURL As String
 
+    ''' <summary>
+    ''' Sets up the processor of one marketplace (p_strWhere: AUTODB, FINN or ZETT) for one
+    ''' partner: provider BELVEVO-&lt;marketplace&gt;, the FTP account and server, the run stamp, the
+    ''' publish folder and the database connection.
+    ''' </summary>
+    Protected Sub New(ByVal p_strWhere As String, ByVal p_strFTPUser As String, ByVal p_strParnerId As String, ByVal p_listPartnerNr As List(Of String))
+
+        m_strProvider = "BELVEVO-" & p_strWhere
+        m_strPartnerId = p_strParnerId.ToUpper()
+        m_listPartnerNr = p_listPartnerNr
+
+        'FTP
+        Dim strUserTest As String = p_strFTPUser
+        Dim strPasswordTest As String = "<FTP_PASSWORD_TEST>"
+        Dim strUserProd As String = p_strFTPUser
+        Dim strPasswordProd As String = "<FTP_PASSWORD_PROD>"
+        ' Only the exact strings "True" and "TRUE" select production. Any other value, such as
+        ' "true", uses the test account and test URL.
+        If CONFIG(p_strWhere & ".PRODUKSJON") = "True" Or CONFIG(p_strWhere & ".PRODUKSJON") = "TRUE" Then
+            'Production
+            m_objFTPClient = New FTPClient(strUserProd, strPasswordProd)
+            m_strFTPServerURL = CONFIG(p_strWhere & ".FTP_URL_PROD")
+        Else
+            'Test
+            m_objFTPClient = New FTPClient(strUserTest, strPasswordTest)
+            m_strFTPServerURL = CONFIG(p_strWhere & ".FTP_URL_TEST")
+        End If
+
+        m_dtToday = DateTime.Now()
+        ' Computed once here so that the publish folder, feed file, upload name and result name of
+        ' a run all share one stamp. ProcessResultFiles therefore looks only for the result of
+        ' this instance's own upload.
+        m_strTodayFilenameFormat = AddZeroIfNeeded(m_dtToday.Day()) & "-" & _
+                                   AddZeroIfNeeded(m_dtToday.Month()) & "-" & _
+                                   m_dtToday.Year().ToString & "-" & _
+                                   AddZeroIfNeeded(m_dtToday.Hour()) & _
+                                   AddZeroIfNeeded(m_dtToday.Minute())
+
+        ' The publish folder is named provider_partner_stamp, and a feed inside uses the same
+        ' name with ".xml".
+        m_strBaseDirectoryPath = UNC_PATH & "\WEBIntegrasjon\Process" & p_strWhere & "\Publish\" & _
+                                 m_strProvider & "_" & _
+                                 m_strPartnerId & "_" & _
+                                 m_strTodayFilenameFormat
+
+        ' m_trackAds holds one entry per ad sent, each with exactly one of the new, update, stop
+        ' or sold flags set. The result pass walks this list.
+        m_trackAds = New List(Of Ad)
+
+        ' The connection opened here is used by every query of the processor.
+        OpenDBConnection()
+
+    End Sub
+
     Public ReadOnly Property strBaseDirectoryPath() As String
         Get
             Return m_strBaseDirectoryPath

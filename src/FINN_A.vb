@@ -9,41 +9,7 @@ Public Class FINN_A
 
     Public Sub New(ByVal p_strParnerId As String, ByVal p_listPartnerNr As List(Of String))
 
-        m_strProvider = "BELVEVO-FINN"
-        m_strPartnerId = p_strParnerId.ToUpper()
-        m_listPartnerNr = p_listPartnerNr
-
-        'FTP
-        Dim strUserTest As String = "finnftpuser"
-        Dim strPasswordTest As String = "<FTP_PASSWORD_TEST>"
-        Dim strUserProd As String = "finnftpuser"
-        Dim strPasswordProd As String = "<FTP_PASSWORD_PROD>"
-        ' As for AUTODB, only the exact strings "True" and "TRUE" select production.
-        If CONFIG("FINN.PRODUKSJON") = "True" Or CONFIG("FINN.PRODUKSJON") = "TRUE" Then
-            'Production
-            m_objFTPClient = New FTPClient(strUserProd, strPasswordProd)
-            m_strFTPServerURL = CONFIG("FINN.FTP_URL_PROD")
-        Else
-            'Test
-            m_objFTPClient = New FTPClient(strUserTest, strPasswordTest)
-            m_strFTPServerURL = CONFIG("FINN.FTP_URL_TEST")
-        End If
-
-        ' One stamp for the publish folder, the files, the upload and the result names of this
-        ' run, in the same form as AUTODB_A's (day-month-year-hourminute).
-        m_dtToday = DateTime.Now()
-        m_strTodayFilenameFormat = m_dtToday.ToString("dd-MM-yyyy-HHmm")
-
-        m_strBaseDirectoryPath = UNC_PATH & "\WEBIntegrasjon\ProcessFINN\Publish\" & _
-                                 m_strProvider & "_" & _
-                                 m_strPartnerId & "_" & _
-                                 m_strTodayFilenameFormat
-
-        ' One entry per ad whose files were written, with exactly one of the new, update, stop or
-        ' sold flags set. The result pass walks this list.
-        m_trackAds = New List(Of Ad)
-
-        OpenDBConnection()
+        MyBase.New("FINN", "finnftpuser", p_strParnerId, p_listPartnerNr)
 
     End Sub
 

@@ -15,40 +15,8 @@ Public Class ZETT_A
 
     Public Sub New(ByVal p_strParnerId As String, ByVal p_listPartnerNr As List(Of String))
 
-        m_strProvider = "BELVEVO-ZETT"
-        m_strPartnerId = p_strParnerId.ToUpper()
-        m_listPartnerNr = p_listPartnerNr
-
-        'FTP
-        Dim strUserTest As String = "zettftpuser"
-        Dim strPasswordTest As String = "<FTP_PASSWORD_TEST>"
-        Dim strUserProd As String = "zettftpuser"
-        Dim strPasswordProd As String = "<FTP_PASSWORD_PROD>"
-        ' As for AUTODB, only the exact strings "True" and "TRUE" select production.
-        If CONFIG("ZETT.PRODUKSJON") = "True" Or CONFIG("ZETT.PRODUKSJON") = "TRUE" Then
-            'Production
-            m_objFTPClient = New FTPClient(strUserProd, strPasswordProd)
-            m_strFTPServerURL = CONFIG("ZETT.FTP_URL_PROD")
-        Else
-            'Test
-            m_objFTPClient = New FTPClient(strUserTest, strPasswordTest)
-            m_strFTPServerURL = CONFIG("ZETT.FTP_URL_TEST")
-        End If
-
-        ' One stamp for the publish folder, feed, upload and result names of this run, in the
-        ' same form as AUTODB_A's (day-month-year-hourminute).
-        m_dtToday = DateTime.Now()
-        m_strTodayFilenameFormat = m_dtToday.ToString("dd-MM-yyyy-HHmm")
-
-        m_strBaseDirectoryPath = UNC_PATH & "\WEBIntegrasjon\ProcessZETT\Publish\" & _
-                                 m_strProvider & "_" & _
-                                 m_strPartnerId & "_" & _
-                                 m_strTodayFilenameFormat
-
-        m_trackAds = New List(Of Ad)
+        MyBase.New("ZETT", "zettftpuser", p_strParnerId, p_listPartnerNr)
         m_xmlElements = New List(Of XElement)
-
-        OpenDBConnection()
 
     End Sub
 

@@ -7,10 +7,6 @@ Public Class AutodbTests
         Return New RUN("AUTODBPARTNER1", Utility_CONFIG.AUTODB_DISTINCT_PARTNERIDS("AUTODBPARTNER1"), "AUTODB")
     End Function
 
-    Private Function WebAd(ByVal p_strColumn As String, ByVal p_intWebAdID As Integer) As Object
-        Return TestEnv.Scalar("SELECT " & p_strColumn & " FROM WebAd WHERE WebAdID=?", p_intWebAdID)
-    End Function
-
     <Fact>
     Public Sub Run_PublishesNewUpdateStopAndSold()
         TestEnv.FreshDealer()
@@ -29,13 +25,13 @@ Public Class AutodbTests
             End Using
         End Using
 
-        Assert.IsType(Of DateTime)(WebAd("PublisertDato", 8))
-        Assert.Equal("http://www.autodb.example/ad/000008", WebAd("Url", 8))
-        Assert.IsType(Of DateTime)(WebAd("BilderOppdatertDato", 8))
-        Assert.True(CDate(WebAd("AnnonseOppdatertDato", 10)) > #1/1/2026#)
-        Assert.IsType(Of DateTime)(WebAd("StoppetDato", 11))
-        Assert.IsType(Of DateTime)(WebAd("StoppetDato", 12))
-        Assert.Equal(DBNull.Value, WebAd("PublisertDato", 9))
+        Assert.IsType(Of DateTime)(TestEnv.WebAd("PublisertDato", 8))
+        Assert.Equal("http://www.autodb.example/ad/000008", TestEnv.WebAd("Url", 8))
+        Assert.IsType(Of DateTime)(TestEnv.WebAd("BilderOppdatertDato", 8))
+        Assert.True(CDate(TestEnv.WebAd("AnnonseOppdatertDato", 10)) > #1/1/2026#)
+        Assert.IsType(Of DateTime)(TestEnv.WebAd("StoppetDato", 11))
+        Assert.IsType(Of DateTime)(TestEnv.WebAd("StoppetDato", 12))
+        Assert.Equal(DBNull.Value, TestEnv.WebAd("PublisertDato", 9))
         Assert.Equal(0L, CLng(TestEnv.Scalar("SELECT COUNT(*) FROM WebAd WHERE AnnonseHvor=? AND TilProsess=1", "AUTODB")))
     End Sub
 
@@ -48,9 +44,9 @@ Public Class AutodbTests
         TestEnv.WaitForMarketResult("AUTODB")
         objRun.ProsessResultFilesForPartner()
 
-        Assert.IsType(Of DateTime)(WebAd("AnnonseFeiletDato", 8))
-        Assert.IsType(Of DateTime)(WebAd("BilderFeiletDato", 8))
-        Assert.Equal(DBNull.Value, WebAd("PublisertDato", 8))
+        Assert.IsType(Of DateTime)(TestEnv.WebAd("AnnonseFeiletDato", 8))
+        Assert.IsType(Of DateTime)(TestEnv.WebAd("BilderFeiletDato", 8))
+        Assert.Equal(DBNull.Value, TestEnv.WebAd("PublisertDato", 8))
     End Sub
 
     <Fact>
@@ -65,8 +61,8 @@ Public Class AutodbTests
         objRun.ProsessResultFilesForPartner()
 
         Assert.Equal(4L, CLng(TestEnv.Scalar("SELECT COUNT(*) FROM WebAd WHERE AnnonseHvor=? AND TilProsess=1", "AUTODB")))
-        Assert.Equal("True", WebAd("BilderEndret", 8).ToString())
-        Assert.Equal(DBNull.Value, WebAd("PublisertDato", 8))
+        Assert.Equal("True", TestEnv.WebAd("BilderEndret", 8).ToString())
+        Assert.Equal(DBNull.Value, TestEnv.WebAd("PublisertDato", 8))
     End Sub
 
 End Class

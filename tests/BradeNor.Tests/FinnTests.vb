@@ -7,10 +7,6 @@ Public Class FinnTests
         Return New RUN("FINNPARTNER1", Utility_CONFIG.FINN_DISTINCT_PARTNERIDS("FINNPARTNER1"), "FINN")
     End Function
 
-    Private Function WebAd(ByVal p_strColumn As String, ByVal p_intWebAdID As Integer) As Object
-        Return TestEnv.Scalar("SELECT " & p_strColumn & " FROM WebAd WHERE WebAdID=?", p_intWebAdID)
-    End Function
-
     <Fact>
     Public Sub Run_PublishesNewUpdateStopAndSold()
         TestEnv.FreshDealer()
@@ -41,14 +37,14 @@ Public Class FinnTests
         End Using
 
         For Each intWebAdID As Integer In {1, 2, 3}
-            Assert.IsType(Of DateTime)(WebAd("PublisertDato", intWebAdID))
-            Assert.IsType(Of DateTime)(WebAd("BilderOppdatertDato", intWebAdID))
-            Assert.Equal("http://www.finn.example/ad/00000" & intWebAdID, WebAd("Url", intWebAdID))
+            Assert.IsType(Of DateTime)(TestEnv.WebAd("PublisertDato", intWebAdID))
+            Assert.IsType(Of DateTime)(TestEnv.WebAd("BilderOppdatertDato", intWebAdID))
+            Assert.Equal("http://www.finn.example/ad/00000" & intWebAdID, TestEnv.WebAd("Url", intWebAdID))
         Next
-        Assert.True(CDate(WebAd("AnnonseOppdatertDato", 5)) > #1/1/2026#)
-        Assert.IsType(Of DateTime)(WebAd("StoppetDato", 6))
-        Assert.IsType(Of DateTime)(WebAd("StoppetDato", 7))
-        Assert.Equal(DBNull.Value, WebAd("PublisertDato", 4))
+        Assert.True(CDate(TestEnv.WebAd("AnnonseOppdatertDato", 5)) > #1/1/2026#)
+        Assert.IsType(Of DateTime)(TestEnv.WebAd("StoppetDato", 6))
+        Assert.IsType(Of DateTime)(TestEnv.WebAd("StoppetDato", 7))
+        Assert.Equal(DBNull.Value, TestEnv.WebAd("PublisertDato", 4))
         Assert.Equal(0L, CLng(TestEnv.Scalar("SELECT COUNT(*) FROM WebAd WHERE AnnonseHvor=? AND TilProsess=1", "FINN")))
     End Sub
 
@@ -62,9 +58,9 @@ Public Class FinnTests
         TestEnv.WaitForMarketResult("FINN")
         objRun.ProsessResultFilesForPartner()
 
-        Assert.IsType(Of DateTime)(WebAd("AnnonseFeiletDato", 1))
-        Assert.IsType(Of DateTime)(WebAd("BilderFeiletDato", 1))
-        Assert.Equal(DBNull.Value, WebAd("PublisertDato", 1))
+        Assert.IsType(Of DateTime)(TestEnv.WebAd("AnnonseFeiletDato", 1))
+        Assert.IsType(Of DateTime)(TestEnv.WebAd("BilderFeiletDato", 1))
+        Assert.Equal(DBNull.Value, TestEnv.WebAd("PublisertDato", 1))
     End Sub
 
 End Class

@@ -47,6 +47,13 @@ Public Module TestEnv
         End Using
     End Function
 
+    ''' <summary>
+    ''' One column of one WebAd row.
+    ''' </summary>
+    Public Function WebAd(ByVal p_strColumn As String, ByVal p_intWebAdID As Integer) As Object
+        Return Scalar("SELECT " & p_strColumn & " FROM WebAd WHERE WebAdID=?", p_intWebAdID)
+    End Function
+
     Public Sub Exec(ByVal p_strSql As String, ParamArray p_arrValues() As Object)
         Using objConn As New OdbcConnection(Utility_CONFIG.CONN_STRING)
             objConn.Open()
