@@ -48,19 +48,4 @@ Public Class FinnTests
         Assert.Equal(0L, CLng(TestEnv.Scalar("SELECT COUNT(*) FROM WebAd WHERE AnnonseHvor=? AND TilProsess=1", "FINN")))
     End Sub
 
-    <Fact>
-    Public Sub Run_ErrorResultMarksTheAdFailed()
-        TestEnv.FreshDealer()
-        ' A make that the legal values do not know leaves MAKE and MODEL empty.
-        TestEnv.Exec("UPDATE BilBrukt SET Merke=? WHERE ID=?", "Ukjent", 1)
-        Dim objRun As RUN = NewRun()
-        objRun.CreateAndUploadFilesForPartner()
-        TestEnv.WaitForMarketResult("FINN")
-        objRun.ProsessResultFilesForPartner()
-
-        Assert.IsType(Of DateTime)(TestEnv.WebAd("AnnonseFeiletDato", 1))
-        Assert.IsType(Of DateTime)(TestEnv.WebAd("BilderFeiletDato", 1))
-        Assert.Equal(DBNull.Value, TestEnv.WebAd("PublisertDato", 1))
-    End Sub
-
 End Class

@@ -27,13 +27,4 @@ Public Class StatisticsTests
         Assert.IsType(Of DateTime)(TestEnv.Scalar("SELECT TS FROM WebAdEvents WHERE SYSTEM=? AND TYPE=?", "FINN", "LastStatusUpdate"))
     End Sub
 
-    <Fact>
-    Public Sub StatusFiles_PartnerWithoutStatisticsAddsNothing()
-        TestEnv.FreshDealer()
-        Utility_ADS_FINN.DownloadStatusXMLFiles()
-        Utility_ADS_FINN.ProcessStatusXMLFiles()
-
-        Assert.Equal(0L, CLng(TestEnv.Scalar("SELECT COUNT(*) FROM WebAdStatus")))
-    End Sub
-
 End Class

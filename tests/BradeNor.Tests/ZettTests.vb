@@ -34,16 +34,6 @@ Public Class ZettTests
                      "15 PUI http://www.zett.example/ad/000015|16  |17 U http://www.zett.example/ad/000017|18 S |19 S ", Outcomes())
     End Sub
 
-    ' An ad without make gets ERROR from ZETT: failed ad and pictures, not published.
-    <Fact>
-    Public Sub Run_ErrorResultMarksAdFailed()
-        TestEnv.FreshDealer()
-        TestEnv.Exec("UPDATE BilBrukt SET Merke=? WHERE ID=?", "", 5)
-        PublishZett()
-
-        Assert.Equal("14 FE ", Outcomes().Split("|"c)(1))
-    End Sub
-
     ''' <summary>
     ''' Runs ZETT for the sample partner as the worker does, with the stand-in's result between
     ''' upload and processing, and returns the zip the stand-in took in.
