@@ -93,6 +93,36 @@ Public Class AdProcessorSuper
         'Use this method in sub classes
     End Function
 
+    ''' <summary>
+    ''' Hands every WebAd row of marketplace p_strWhere that is set to be processed (within the
+    ''' partner's departments when p_bUseDepartments) to p_actRow. A row that fails is logged and
+    ''' skipped; once, after the loop, the flags of every row of the marketplace in that scope are
+    ''' cleared, so failed rows too. Nothing is cleared when no row was read.
+    ''' </summary>
+    Protected Sub ProcessWebAdRows(ByVal p_strWhere As String, ByVal p_bUseDepartments As Boolean, ByVal p_actRow As Action(Of OdbcDataReader))
+        Dim strDepartments As String = If(p_bUseDepartments, " AND " & Utility_ADS_DEPARTMENTS.GetSqlDepartmentCriteria(m_listPartnerNr), "")
+        Dim objOdbcCommand1 As New OdbcCommand("SELECT * FROM WebAd WHERE IsNull(StoppetDato) AND TilProsess=1 AND AnnonseHvor = ?" & strDepartments, m_objOdbcConnection)
+        objOdbcCommand1.Parameters.AddWithValue("?", p_strWhere)
+        Dim objReader1 As OdbcDataReader = objOdbcCommand1.ExecuteReader()
+
+        If objReader1.HasRows Then
+            While objReader1.Read()
+                Try
+                    p_actRow(objReader1)
+                Catch ex As Exception
+                    Log("----------Processing failed for object with WebAdID : " & CStr(objReader1.Item("WebAdID")) & " Processing next..", ex)
+                End Try
+            End While
+
+            Dim objOdbcCommand2 As New OdbcCommand("UPDATE WebAd SET TilProsess=0,BilderEndret=0 WHERE AnnonseHvor = ?" & strDepartments, m_objOdbcConnection)
+            objOdbcCommand2.Parameters.AddWithValue("?", p_strWhere)
+            objOdbcCommand2.ExecuteNonQuery()
+        Else
+            Log("--------" & p_strWhere & ":  INFO No record set to process in DB for partner: " & m_strPartnerId)
+        End If
+        objReader1.Close()
+    End Sub
+
     '*****************************************************************************************
     '* Name:                ProcessResultFiles
     '*****************************************************************************************

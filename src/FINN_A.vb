@@ -25,77 +25,47 @@ Public Class FINN_A
         ' The files and pictures of every ad go straight into the publish folder.
         m_strXmlFolderPath = m_strBaseDirectoryPath & "\"
 
-        'Read the DB for records to process
-        Dim strSqlText1 As String = ""
-        If FINN_USE_DEPARTMENTS Then
-            strSqlText1 = "SELECT * FROM WebAd WHERE IsNull(StoppetDato) AND TilProsess=1 AND AnnonseHvor = 'FINN' AND " & Utility_ADS_DEPARTMENTS.GetSqlDepartmentCriteria(m_listPartnerNr)
-        Else
-            strSqlText1 = "SELECT * FROM WebAd WHERE IsNull(StoppetDato) AND TilProsess=1 AND AnnonseHvor = 'FINN'"
-        End If
-        Dim objOdbcCommand1 As New Odbc.OdbcCommand(strSqlText1, m_objOdbcConnection)
-        Dim objReader1 As Odbc.OdbcDataReader = objOdbcCommand1.ExecuteReader()
+        ' Each WebAd row set to be processed, as AUTODB_A reads them.
+        ProcessWebAdRows("FINN", FINN_USE_DEPARTMENTS, Sub(objRow As Odbc.OdbcDataReader)
+            Dim bAdPublished As Boolean = IsAdPublished(objRow)
+            Dim bAdSelected As Boolean = IsAdSelected(objRow)
+            Dim nWebAdID As Integer = CType(objRow("WebAdID"), Integer)
+            Dim nBilID As Integer = CType(objRow("BilID"), Integer)
+            Dim adType As String = CheckAdTypeAUTODB(nBilID)
+            Log("------------FINN Prosessing WebAdID:" & nWebAdID & " BilID:" & nBilID & " " & adType)
 
-        If objReader1.HasRows Then
-            While objReader1.Read()
+            Dim objWebAdUpdate As New Ad
+            objWebAdUpdate.s_strWebNum = Utility_ADS_GENERAL.CalculateWebNumFromWebID(nWebAdID)
+            objWebAdUpdate.s_intBilID = nBilID
 
-                Try
-                    Dim bAdPublished As Boolean = IsAdPublished(objReader1)
-                    Dim bAdSelected As Boolean = IsAdSelected(objReader1)
-                    Dim nWebAdID As Integer = CType(objReader1("WebAdID"), Integer)
-                    Dim nBilID As Integer = CType(objReader1("BilID"), Integer)
-                    Dim adType As String = CheckAdTypeAUTODB(nBilID)
-                    Log("------------FINN Prosessing WebAdID:" & nWebAdID & " BilID:" & nBilID & " " & adType)
-
-                    Dim objWebAdUpdate As New Ad
-                    objWebAdUpdate.s_strWebNum = Utility_ADS_GENERAL.CalculateWebNumFromWebID(nWebAdID)
-                    objWebAdUpdate.s_intBilID = nBilID
-
-                    ' The same decision as AUTODB_A: new and update only for the kinds FINN takes
-                    ' here (car, motorcycle, boat), stop and sold for any kind.
-                    If bAdSelected And Not bAdPublished Then
-                        objWebAdUpdate.s_bIsNewAd = True
-                        objWebAdUpdate.s_bUploadImages = True
-                    ElseIf Not bAdSelected And bAdPublished Then
-                        objWebAdUpdate.s_bIsStopAd = True
-                    ElseIf bAdSelected And bAdPublished Then
-                        If CheckIsObjectSold(nBilID, m_objOdbcConnection) = True Then
-                            objWebAdUpdate.s_bIsSoldAd = True
-                        Else
-                            objWebAdUpdate.s_bIsUpdateAd = True
-                            objWebAdUpdate.s_bUploadImages = IsAdUpdateImages(objReader1)
-                        End If
-                    Else
-                        Log("------------No action since ad is not selected and not published - WebAdID : " & nWebAdID & " BilID : " & nBilID)
-                    End If
-
-                    If (objWebAdUpdate.s_bIsNewAd Or objWebAdUpdate.s_bIsUpdateAd) And _
-                       adType <> "TYPE-CAR" And adType <> "TYPE-MC" And adType <> "TYPE-BOAT" Then
-                        Log("------------FINN: " & adType & " ----> NOT SUPPORTED - WebAdID : " & nWebAdID)
-                    ElseIf objWebAdUpdate.s_bIsNewAd Or objWebAdUpdate.s_bIsUpdateAd Or objWebAdUpdate.s_bIsStopAd Or objWebAdUpdate.s_bIsSoldAd Then
-                        WriteAdFiles(objWebAdUpdate, adType)
-                        ' Tracked only once its files are written, so an ad that fails earlier is
-                        ' not looked up in the result.
-                        m_trackAds.Add(objWebAdUpdate)
-                    End If
-                Catch ex As Exception
-                    ' A failing row is logged and skipped; the flag reset after the loop still
-                    ' clears it.
-                    Log("----------Processing failed for object with WebAdID : " & CStr(objReader1.Item("WebAdID")) & " Processing next..", ex)
-                End Try
-            End While
-
-            Dim strSqlText2 As String = ""
-            If FINN_USE_DEPARTMENTS Then
-                strSqlText2 = "UPDATE WebAd SET TilProsess=0,BilderEndret=0 WHERE AnnonseHvor = 'FINN' AND " & Utility_ADS_DEPARTMENTS.GetSqlDepartmentCriteria(m_listPartnerNr)
+            ' The same decision as AUTODB_A: new and update only for the kinds FINN takes
+            ' here (car, motorcycle, boat), stop and sold for any kind.
+            If bAdSelected And Not bAdPublished Then
+                objWebAdUpdate.s_bIsNewAd = True
+                objWebAdUpdate.s_bUploadImages = True
+            ElseIf Not bAdSelected And bAdPublished Then
+                objWebAdUpdate.s_bIsStopAd = True
+            ElseIf bAdSelected And bAdPublished Then
+                If CheckIsObjectSold(nBilID, m_objOdbcConnection) = True Then
+                    objWebAdUpdate.s_bIsSoldAd = True
+                Else
+                    objWebAdUpdate.s_bIsUpdateAd = True
+                    objWebAdUpdate.s_bUploadImages = IsAdUpdateImages(objRow)
+                End If
             Else
-                strSqlText2 = "UPDATE WebAd set TilProsess=0,BilderEndret=0 WHERE AnnonseHvor = 'FINN'"
+                Log("------------No action since ad is not selected and not published - WebAdID : " & nWebAdID & " BilID : " & nBilID)
             End If
-            Dim objOdbcCommand2 As New Odbc.OdbcCommand(strSqlText2, m_objOdbcConnection)
-            objOdbcCommand2.ExecuteNonQuery()
-        Else
-            Log("--------FINN:  INFO No record set to process in DB for partner: " & m_strPartnerId)
-        End If
-        objReader1.Close()
+
+            If (objWebAdUpdate.s_bIsNewAd Or objWebAdUpdate.s_bIsUpdateAd) And _
+               adType <> "TYPE-CAR" And adType <> "TYPE-MC" And adType <> "TYPE-BOAT" Then
+                Log("------------FINN: " & adType & " ----> NOT SUPPORTED - WebAdID : " & nWebAdID)
+            ElseIf objWebAdUpdate.s_bIsNewAd Or objWebAdUpdate.s_bIsUpdateAd Or objWebAdUpdate.s_bIsStopAd Or objWebAdUpdate.s_bIsSoldAd Then
+                WriteAdFiles(objWebAdUpdate, adType)
+                ' Tracked only once its files are written, so an ad that fails earlier is
+                ' not looked up in the result.
+                m_trackAds.Add(objWebAdUpdate)
+            End If
+        End Sub)
 
         Return m_trackAds.Count > 0
 

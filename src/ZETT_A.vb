@@ -31,75 +31,47 @@ Public Class ZETT_A
 
         m_strXmlFolderPath = m_strBaseDirectoryPath & "\"
 
-        'Read the DB for records to process
-        Dim strSqlText1 As String = ""
-        If ZETT_USE_DEPARTMENTS Then
-            strSqlText1 = "SELECT * FROM WebAd WHERE IsNull(StoppetDato) AND TilProsess=1 AND AnnonseHvor = 'ZETT' AND " & Utility_ADS_DEPARTMENTS.GetSqlDepartmentCriteria(m_listPartnerNr)
-        Else
-            strSqlText1 = "SELECT * FROM WebAd WHERE IsNull(StoppetDato) AND TilProsess=1 AND AnnonseHvor = 'ZETT'"
-        End If
-        Dim objOdbcCommand1 As New Odbc.OdbcCommand(strSqlText1, m_objOdbcConnection)
-        Dim objReader1 As Odbc.OdbcDataReader = objOdbcCommand1.ExecuteReader()
+        ' Each WebAd row set to be processed, as AUTODB_A reads them.
+        ProcessWebAdRows("ZETT", ZETT_USE_DEPARTMENTS, Sub(objRow As Odbc.OdbcDataReader)
+            Dim bAdPublished As Boolean = IsAdPublished(objRow)
+            Dim bAdSelected As Boolean = IsAdSelected(objRow)
+            Dim bUpdateImages As Boolean = IsAdUpdateImages(objRow)
+            Dim nWebAdID As Integer = CType(objRow("WebAdID"), Integer)
+            Dim nBilID As Integer = CType(objRow("BilID"), Integer)
 
-        If objReader1.HasRows Then
-            While objReader1.Read()
+            ' The ZETT class for the vehicle's kind, Nothing for a kind ZETT does not take;
+            ' stop and sold are sent for any kind.
+            Dim adType As String = CheckAdTypeAUTODB(nBilID)
+            Dim objZETT As Object = Nothing
+            Select Case adType
+                Case "TYPE-CAR"
+                    objZETT = New ZETTCAR
+                Case "TYPE-MC"
+                    objZETT = New ZETTMC
+                Case "TYPE-BOAT"
+                    objZETT = New ZETTBOAT
+            End Select
+            Log("------------ZETT Prosessing WebAdID:" & nWebAdID & " BilID:" & nBilID & " " & adType & _
+                If(objZETT Is Nothing, " ----> NOT SUPPORTED", " ----> OK"))
 
-                Try
-                    Dim bAdPublished As Boolean = IsAdPublished(objReader1)
-                    Dim bAdSelected As Boolean = IsAdSelected(objReader1)
-                    Dim bUpdateImages As Boolean = IsAdUpdateImages(objReader1)
-                    Dim nWebAdID As Integer = CType(objReader1("WebAdID"), Integer)
-                    Dim nBilID As Integer = CType(objReader1("BilID"), Integer)
-
-                    ' The ZETT class for the vehicle's kind, Nothing for a kind ZETT does not take;
-                    ' stop and sold are sent for any kind.
-                    Dim adType As String = CheckAdTypeAUTODB(nBilID)
-                    Dim objZETT As Object = Nothing
-                    Select Case adType
-                        Case "TYPE-CAR"
-                            objZETT = New ZETTCAR
-                        Case "TYPE-MC"
-                            objZETT = New ZETTMC
-                        Case "TYPE-BOAT"
-                            objZETT = New ZETTBOAT
-                    End Select
-                    Log("------------ZETT Prosessing WebAdID:" & nWebAdID & " BilID:" & nBilID & " " & adType & _
-                        If(objZETT Is Nothing, " ----> NOT SUPPORTED", " ----> OK"))
-
-                    ' The same decision as AUTODB_A. ZETT has no sold message, so a sold vehicle
-                    ' is withdrawn with a ZETTSTOP like a deselected one.
-                    If bAdSelected And Not bAdPublished Then
-                        If objZETT IsNot Nothing Then
-                            AddAd(objZETT, nWebAdID, nBilID, True, True)
-                        End If
-                    ElseIf Not bAdSelected And bAdPublished Then
-                        AddAd(New ZETTSTOP, nWebAdID, nBilID, False, False)
-                    ElseIf bAdSelected And bAdPublished Then
-                        If CheckIsObjectSold(nBilID, m_objOdbcConnection) = True Then
-                            AddAd(New ZETTSTOP, nWebAdID, nBilID, False, False)
-                        ElseIf objZETT IsNot Nothing Then
-                            AddAd(objZETT, nWebAdID, nBilID, bUpdateImages, False)
-                        End If
-                    Else
-                        Log("------------No action since ad is not selected and not published - WebAdID : " & nWebAdID & " BilID : " & nBilID)
-                    End If
-                Catch ex As Exception
-                    Log("----------Processing failed for object with WebAdID : " & CStr(objReader1.Item("WebAdID")) & " Processing next..", ex)
-                End Try
-            End While
-
-            Dim strSqlText2 As String = ""
-            If ZETT_USE_DEPARTMENTS Then
-                strSqlText2 = "UPDATE WebAd SET TilProsess=0,BilderEndret=0 WHERE AnnonseHvor = 'ZETT' AND " & Utility_ADS_DEPARTMENTS.GetSqlDepartmentCriteria(m_listPartnerNr)
+            ' The same decision as AUTODB_A. ZETT has no sold message, so a sold vehicle
+            ' is withdrawn with a ZETTSTOP like a deselected one.
+            If bAdSelected And Not bAdPublished Then
+                If objZETT IsNot Nothing Then
+                    AddAd(objZETT, nWebAdID, nBilID, True, True)
+                End If
+            ElseIf Not bAdSelected And bAdPublished Then
+                AddAd(New ZETTSTOP, nWebAdID, nBilID, False, False)
+            ElseIf bAdSelected And bAdPublished Then
+                If CheckIsObjectSold(nBilID, m_objOdbcConnection) = True Then
+                    AddAd(New ZETTSTOP, nWebAdID, nBilID, False, False)
+                ElseIf objZETT IsNot Nothing Then
+                    AddAd(objZETT, nWebAdID, nBilID, bUpdateImages, False)
+                End If
             Else
-                strSqlText2 = "UPDATE WebAd set TilProsess=0,BilderEndret=0 WHERE AnnonseHvor = 'ZETT'"
+                Log("------------No action since ad is not selected and not published - WebAdID : " & nWebAdID & " BilID : " & nBilID)
             End If
-            Dim objOdbcCommand2 As New Odbc.OdbcCommand(strSqlText2, m_objOdbcConnection)
-            objOdbcCommand2.ExecuteNonQuery()
-        Else
-            Log("--------ZETT:  INFO No record set to process in DB for partner: " & m_strPartnerId)
-        End If
-        objReader1.Close()
+        End Sub)
 
         ' Only an ad that was built completely has an element, so any element means an upload.
         Dim bNeedUpload As Boolean = m_xmlElements.Count > 0
