@@ -341,8 +341,8 @@ Public Class AUTODB_A
                 .PostCode = CONFIG_EX(m_strPartnerId & ".ZIPCODE")
                 .PostLocation = CONFIG_EX(m_strPartnerId & ".POSTLOCATION")
 
-                ' CType of a DBNull to String throws, and only the warranty columns below are
-                ' checked for null. A null in any other column fails the whole ad; the caller logs
+                ' CType of a DBNull to String throws, and only Regnr and the warranty columns below
+                ' are read null-safe. A null in any other column fails the whole ad; the caller logs
                 ' it and moves on to the next row.
                 .Type = CType(objReader("Kjoretoy"), String)
                 .Body = CType(objReader("Karosseri"), String)
@@ -370,7 +370,7 @@ Public Class AUTODB_A
                 ' Only the exact text "True" includes the plate; otherwise RegNumber is written
                 ' empty.
                 If CONFIG("COMMON.DISPLAY_REGNO") = "True" Then
-                    .RegNumber = CType(objReader("Regnr"), String)
+                    .RegNumber = objReader("Regnr") & ""
                 End If
                 .Milage = CType(objReader("Kmstand"), String)
                 .Price = CType(objReader("Utsalg"), String)
@@ -416,6 +416,7 @@ Public Class AUTODB_A
 
             End With
         End If
+        objReader.Close()
         Return objAUTODBCar
     End Function
 

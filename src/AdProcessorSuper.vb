@@ -141,7 +141,7 @@ Public Class AdProcessorSuper
         ' only once the transfer has finished. Expects the archive at the publish folder path plus
         ' ".zip".
         m_objFTPClient.Upload(m_strBaseDirectoryPath & ".zip", strDirectoryFTPPath + strFileName & ".tmp")
-        m_objFTPClient.RenameRemoteFile(strDirectoryFTPPath + strFileName & ".tmp", strFileName & ".zip")
+        m_objFTPClient.RenameRemoteFile(strDirectoryFTPPath + strFileName & ".tmp", strFileName & ".zip").Close()
     End Sub
 
     '*****************************************************************************************

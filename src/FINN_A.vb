@@ -168,7 +168,7 @@ Public Class FINN_A
             .DESCRIPTION = CStr(objReader("Tekst"))
             ' Only the exact text "True" includes the plate, as in AUTODB_A.
             If CONFIG("COMMON.DISPLAY_REGNO") = "True" Then
-                .REGNO = CStr(objReader("Regnr"))
+                .REGNO = objReader("Regnr") & ""
             End If
             For Each strEquipment As String In CreateEquipmentList(CStr(p_nBilId), m_objOdbcConnection)
                 .EquipmentAdd(strEquipment)

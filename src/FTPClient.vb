@@ -53,7 +53,8 @@ Public Class FTPClient
             Finally
                 responseStream.Close()
                 responseStreamReader.Close()
-                destinationStream.Close()
+                If destinationStream IsNot Nothing Then destinationStream.Close()
+                oResponse.Close()
             End Try
 
         Catch ex As Exception
@@ -71,9 +72,11 @@ Public Class FTPClient
             If m_isAnonymousUser = False Then oRequest.Credentials = New NetworkCredential(m_userName, m_password)
             oRequest.Method = WebRequestMethods.Ftp.DeleteFile
             Dim oResponse As FtpWebResponse = CType(oRequest.GetResponse, FtpWebResponse)
+            oResponse.Close()
             Return oResponse.StatusCode
         Catch ex As Exception
             Utility_LOG.Log("Ikke mulig å slette fil over FTP", ex)
+            Throw
         End Try
 
     End Function
@@ -97,7 +100,13 @@ Public Class FTPClient
             responseStream = oResponse.GetResponseStream
             responseStreamReader = New StreamReader(responseStream, System.Text.Encoding.UTF8)
 
-            Dim fileList As String = responseStreamReader.ReadToEnd
+            Dim fileList As String
+            Try
+                fileList = responseStreamReader.ReadToEnd
+            Finally
+                responseStreamReader.Close()
+                oResponse.Close()
+            End Try
             If fileList = "" Then fileList = "~"
 
             fileList = Replace(fileList, vbCrLf, "~")

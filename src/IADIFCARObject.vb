@@ -287,11 +287,11 @@ Public Class IADIFCARObject
         Set(ByVal Value As String)
             'This value need to be opposit, finn has different definitions.
             If Value = "yes" Then
-                ' When "yes" arrives, the registration tax is taken out of the total, matching the
-                ' flipped flag. Any other value, including "Yes", is stored unchanged and leaves
-                ' TOTAL alone.
+                ' When "yes" arrives, the registration tax is taken out of a numeric total, matching
+                ' the flipped flag; an empty or non-numeric tax counts as 0. Any other value,
+                ' including "Yes", is stored unchanged and leaves TOTAL alone.
                 Me.m_att_MOTOR_PRICE_REGISTRATIONTAX_INCLUDED = "no"
-                Me.m_TOTAL = (System.Convert.ToDouble(Me.m_TOTAL) - System.Convert.ToDouble(Me.m_REGISTRATION)).ToString()
+                If IsNumeric(Me.m_TOTAL) Then Me.m_TOTAL = (System.Convert.ToDouble(Me.m_TOTAL) - If(IsNumeric(Me.m_REGISTRATION), System.Convert.ToDouble(Me.m_REGISTRATION), 0)).ToString()
             Else
                 Me.m_att_MOTOR_PRICE_REGISTRATIONTAX_INCLUDED = Value
             End If

@@ -350,10 +350,10 @@ Public Class IADIFMCObject
 
             ' Only the exact lowercase "yes" triggers this branch; "Yes" is stored as given.
             If Value = "yes" Then
-                ' A "yes" is stored as "no" because the registration amount is taken out of TOTAL
-                ' just below.
+                ' A "yes" is stored as "no" because the registration amount (empty or non-numeric
+                ' counts as 0) is taken out of a numeric TOTAL just below.
                 m_att_MOTOR_PRICE__REGISTRATIONTAX_INCLUDED = "no"
-                m_TOTAL = (Convert.ToDouble(m_TOTAL) - Convert.ToDouble(m_REGISTRATION)).ToString
+                If IsNumeric(m_TOTAL) Then m_TOTAL = (Convert.ToDouble(m_TOTAL) - If(IsNumeric(m_REGISTRATION), Convert.ToDouble(m_REGISTRATION), 0)).ToString
             Else
                 m_att_MOTOR_PRICE__REGISTRATIONTAX_INCLUDED = Value
             End If

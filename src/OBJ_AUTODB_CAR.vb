@@ -468,7 +468,7 @@ Public Class OBJ_AUTODB_CAR
                 Case "Steptronic"
                     trans = "Automat"
             End Select
-            mTransmissionId = GetValueFromXML("id", "/LEGALVALUES/CAR/CAR_TRANSMISSION/T[@name='" & Value & "']", "T", Nothing, True)
+            mTransmissionId = GetValueFromXML("id", "/LEGALVALUES/CAR/CAR_TRANSMISSION/T[@name='" & trans & "']", "T", Nothing, True)
             mTransmission = Value
         End Set
     End Property

@@ -49,6 +49,7 @@ Public Module Utility_ADS_DEPARTMENTS
         Else
             UseDepartments = False
         End If
+        reader.Close()
     End Function
 
     ''' <summary>

@@ -181,10 +181,9 @@ Public Module Utility_ADS_GENERAL
         bLoop = True
         l_nStartFrom = 0
 
-        ' Skips the leading zeros; "000042" stops at index 4, so Substring(4, 2) gives "42". The
-        ' text is taken to be the six-character form built by CalculateWebNumFromWebID, since the
-        ' length is worked out from 6.
-        While (bLoop = True)
+        ' Skips the leading zeros but the last character; "000042" stops at index 4, so
+        ' Substring(4) gives "42", and "000000" gives "0".
+        While (bLoop = True And l_nStartFrom < p_strWebNum.Length - 1)
             Dim l_strCharFound As String = ""
             l_strCharFound = p_strWebNum.Substring(l_nStartFrom, 1)
             If l_strCharFound = "0" Then
@@ -195,7 +194,7 @@ Public Module Utility_ADS_GENERAL
         End While
 
         'Remove leading zeroes
-        l_strWebAdID = p_strWebNum.Substring(l_nStartFrom, 6 - l_nStartFrom)
+        l_strWebAdID = p_strWebNum.Substring(l_nStartFrom)
         Return l_strWebAdID
 
 
@@ -358,12 +357,12 @@ Public Module Utility_ADS_GENERAL
 
                 While l_reader_Kontact.Read
 
-                    ' If no Kunde row matches, the fields keep their default values.
+                    ' If no Kunde row matches, the fields keep their default values; a NULL gives "".
                     With l_Details
-                        .NAME = CStr(l_reader_Kontact("Navn"))
-                        .PHONE = CStr(l_reader_Kontact("TelefonPrivat"))
-                        .MOBILE = CStr(l_reader_Kontact("MobilPrivat"))
-                        .EMAIL = CStr(l_reader_Kontact("Epost"))
+                        .NAME = l_reader_Kontact("Navn") & ""
+                        .PHONE = l_reader_Kontact("TelefonPrivat") & ""
+                        .MOBILE = l_reader_Kontact("MobilPrivat") & ""
+                        .EMAIL = l_reader_Kontact("Epost") & ""
                     End With
 
                 End While
@@ -472,7 +471,7 @@ Public Module Utility_ADS_GENERAL
         Dim l_reader As OdbcDataReader = l_Cmd.ExecuteReader
         ' When several rows match, the last one read wins, and with no row the result is "".
         While l_reader.Read
-            l_strInternalNr = CStr(l_reader("Nr"))
+            l_strInternalNr = l_reader("Nr") & ""
         End While
         l_reader.Close()
         l_reader = Nothing
@@ -498,7 +497,7 @@ Public Module Utility_ADS_GENERAL
         Dim l_reader As OdbcDataReader = l_Cmd.ExecuteReader
         ' When several rows match, the last one read wins, and with no row the result is "".
         While l_reader.Read
-            l_strRegNr = CStr(l_reader("Regnr"))
+            l_strRegNr = l_reader("Regnr") & ""
         End While
         l_reader.Close()
         l_reader = Nothing
@@ -518,11 +517,12 @@ Public Module Utility_ADS_GENERAL
         l_Cmd.Parameters.AddWithValue("?", CInt(p_strBilId))
         Dim l_reader As OdbcDataReader = l_Cmd.ExecuteReader
         While l_reader.Read
-            l_strAnsvSelger = CStr(l_reader("AnsvSelger"))
+            l_strAnsvSelger = l_reader("AnsvSelger") & ""
         End While
 
-        ' An AnsvSelger of "0" means no responsible seller, so no Selger lookup is made.
-        If l_strAnsvSelger = "0" Then
+        ' An AnsvSelger of "0", NULL or no car row means no responsible seller, so no Selger
+        ' lookup is made.
+        If l_strAnsvSelger = "0" Or l_strAnsvSelger = "" Then
             l_strSellerUserName = ""
         Else
 
@@ -531,7 +531,7 @@ Public Module Utility_ADS_GENERAL
             l_Cmd_Seller.Parameters.AddWithValue("?", CInt(l_strAnsvSelger))
             Dim l_reader_Seller As OdbcDataReader = l_Cmd_Seller.ExecuteReader
             While l_reader_Seller.Read
-                l_strUserName = CStr(l_reader_Seller("Brukernavn"))
+                l_strUserName = l_reader_Seller("Brukernavn") & ""
             End While
             l_strSellerUserName = l_strUserName
             l_reader_Seller.Close()
@@ -612,7 +612,7 @@ Public Module Utility_ADS_GENERAL
             ' Only the first node matched by the XPath query is read; any later matches are
             ' ignored.
             Dim ElementItem As Xml.XmlNode = l_CodeXMLNodeList.Item(0)
-            Dim byteArray() As Byte = System.Text.Encoding.ASCII.GetBytes(ElementItem.OuterXml)
+            Dim byteArray() As Byte = System.Text.Encoding.UTF8.GetBytes(ElementItem.OuterXml)
             Dim stream As New System.IO.MemoryStream(byteArray)
             Dim XMLreader As System.Xml.XmlReader = System.Xml.XmlReader.Create(stream)
             Dim myDS As New DataSet
@@ -628,9 +628,9 @@ Public Module Utility_ADS_GENERAL
                 l_dr = myDS.Tables(p_strTableNameToGetFieldFrom).Select()
             End If
 
-            ' The first row of the selection wins. The criterion uses DataTable.Select filter
-            ' syntax, not XPath.
-            l_strReturnValue = CStr(l_dr(0).Item(p_strFieldToRetrive))
+            ' The first row of the selection wins, and no row gives "". The criterion uses
+            ' DataTable.Select filter syntax, not XPath.
+            If l_dr.Length > 0 Then l_strReturnValue = CStr(l_dr(0).Item(p_strFieldToRetrive))
 
         End If
 
@@ -726,12 +726,12 @@ Public Module Utility_ADS_GENERAL
                         l_strSQL = "UPDATE WebAd SET BilderFeiletDato=#" & l_strSqlToday & "# WHERE WebAdID=" & l_strWebAdID
                 End Select
 
-                ' An unknown type leaves the SQL empty. The resulting error is swallowed like any
-                ' other, so nothing is written.
+                ' An unknown type leaves the SQL empty. The resulting error is logged like any
+                ' other, and nothing is written.
                 l_Cmd = New OdbcCommand(l_strSQL, p_conn)
                 l_Cmd.ExecuteNonQuery()
             Catch ex As Exception
-
+                Utility_LOG.Log("Exception in result status update " & p_strType & " for " & p_strWebNum, ex)
             End Try
         End If
 

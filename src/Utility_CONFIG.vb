@@ -308,15 +308,17 @@ Public Module Utility_CONFIG
         Dim odbcConn As New OdbcConnection(CONN_STRING)
         odbcConn.Open()
 
-        SetUNCPathAndConnString()
-        PopulateConfigFromDB(odbcConn)
-        SetCompanyName(odbcConn)
-        SetDepartmentValues(odbcConn)
-        AddLoggingPartnerinfoToConfig()
-        SetCustomerInfoLogging(odbcConn)
-
-        odbcConn.Close()
-        odbcConn = Nothing
+        Try
+            SetUNCPathAndConnString()
+            PopulateConfigFromDB(odbcConn)
+            SetCompanyName(odbcConn)
+            SetDepartmentValues(odbcConn)
+            AddLoggingPartnerinfoToConfig()
+            SetCustomerInfoLogging(odbcConn)
+        Finally
+            odbcConn.Close()
+            odbcConn = Nothing
+        End Try
 
     End Sub
 

@@ -76,9 +76,11 @@ Public Module Utility_DATABASE
 
         odbcCommand = New OdbcCommand(p_strSql, odbcConn)
         odbcCommand.ExecuteNonQuery()
+        bSuccess = True
         odbcCommand = Nothing
         DBCloseConn()
 
+        Return bSuccess
     End Function
 
     ''' <summary>
@@ -203,9 +205,9 @@ Public Module Utility_DATABASE
         Dim odbcConn As New OdbcConnection(CONN_STRING)
         odbcConn.Open()
 
-        ' Access date literals are delimited by #. The value has the form yyyy-MM-dd HH:mm,
-        ' without seconds.
-        Dim strSql As String = "UPDATE WebAdEvents SET TS=#" & GetTSForSql() & "# WHERE System='Service' AND Type='ServiceLastRun'"
+        ' Access date literals are delimited by #. The value is the given time in the form
+        ' yyyy-MM-dd HH:mm, without seconds.
+        Dim strSql As String = "UPDATE WebAdEvents SET TS=#" & p_dtNow.ToString("yyyy-MM-dd HH:mm", Globalization.CultureInfo.InvariantCulture) & "# WHERE System='Service' AND Type='ServiceLastRun'"
 
         Dim odbcCommand As New OdbcCommand(strSql, odbcConn)
         odbcCommand.ExecuteNonQuery()

@@ -75,7 +75,7 @@ Public Module Utility_SERVICE
             End If
 
         Catch ex As Exception
-
+            Utility_LOG.Log("--------Utility_SERVICE - Could not start existing SC application", ex)
         End Try
     End Sub
 

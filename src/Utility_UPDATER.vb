@@ -265,8 +265,8 @@ Public Module Utility_UPDATER
         strLine0 = responseStreamReader.ReadLine
         strLine1 = responseStreamReader.ReadLine
 
-        p_strNewVersion = strLine0.Substring(0, 5)
-        p_strNewReqTBVersion = strLine1.Substring(0, 5)
+        p_strNewVersion = strLine0.Trim()
+        p_strNewReqTBVersion = strLine1.Trim()
         responseStreamReader.Close()
         responseStream.Close()
         oResponse.Close()

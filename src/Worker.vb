@@ -147,12 +147,19 @@ Public Class Worker
             My.Computer.FileSystem.WriteAllText(Utility_GENERAL.GetMyDir() & "\ERROR_IN_WORKER.txt", "Exception i DoWork" & ex.ToString & vbCrLf & vbCrLf, True)
             Utility_NOTIFY.NOTIFYBelvevoEmail(System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Generell Exception fanget, sover i en time og kaller saa RunEternalLoop() igjen. " & Environment.NewLine & "====MESSAGE=========================================================================================" & Environment.NewLine & ex.Message & Environment.NewLine & "====STACKTRACE======================================================================================" & Environment.NewLine & ex.StackTrace)
             Utility_NOTIFY.NOTIFYBelvevoErrorDetail(System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "General Exception caught, sleep for 1 hour then relaunch LOOP: " & ex.Message)
-            Utility_GENERAL.SleepMinutes(60)
-
-            ' RunEternalLoop is called from inside the handler, so an exception from this second
-            ' loop is not caught here and leaves DoWork.
-            Utility_DATABASE.SetAllAdsToBeProsessed()
-            RunEternalLoop()
+            ' Every later failure is logged and sleeps one hour again, so no exception leaves
+            ' DoWork and ends the service process.
+            Do
+                Utility_GENERAL.SleepMinutes(60)
+                Try
+                    Utility_DATABASE.SetAllAdsToBeProsessed()
+                    RunEternalLoop()
+                    Exit Do
+                Catch exAgain As Exception When Not TypeOf exAgain Is Threading.ThreadAbortException
+                    Utility_LOG.Log("----MAJOR EXCEPTION IN DOWORK " & exAgain.Message, exAgain)
+                    Utility_LOG.Log("----SLEEP ONE HOUR THEN CALL RUNETERNALLOOP AGAIN", Nothing)
+                End Try
+            Loop
 
 
         End Try

@@ -4,6 +4,8 @@ Imports java.io
 
 Public Class ZipFileCreator
 
+    Private m_colEntryNames As New List(Of String)
+
     ''' <summary>
     ''' A path that is neither an existing file nor folder writes nothing.
     ''' </summary>
@@ -17,9 +19,11 @@ Public Class ZipFileCreator
         If System.IO.File.Exists(sPath) Then
 
             Dim file As New FileInfo(sPath)
-            ' "C:\ads\banner.gif" gives "C:\ads\banner.zip"; an existing file there is
-            ' overwritten.
-            fos = New FileOutputStream(sPath.Replace(file.Extension, ".zip"))
+            ' "C:\ads\banner.gif" gives "C:\ads\banner.zip" and "C:\ads\banner.zip" gives
+            ' "C:\ads\banner.zip.zip"; an existing file there is overwritten.
+            Dim strZipPath As String = sPath.Substring(0, sPath.Length - file.Extension.Length) & ".zip"
+            If String.Equals(strZipPath, sPath, StringComparison.OrdinalIgnoreCase) Then strZipPath = sPath & ".zip"
+            fos = New FileOutputStream(strZipPath)
             zos = New ZipOutputStream(fos)
 
             ZipOneFile(fos, zos, sPath)
@@ -40,7 +44,8 @@ Public Class ZipFileCreator
             fos = New FileOutputStream(sPath & ".zip")
             zos = New ZipOutputStream(fos)
             di = New DirectoryInfo(sPath)
-            ZipDirectory(fos, zos, di, sPath)
+            m_colEntryNames.Clear()
+            ZipDirectory(fos, zos, di, di.FullName)
 
             zos.close()
             fos.close()
@@ -65,9 +70,12 @@ Public Class ZipFileCreator
         'add files
         For Each file As FileInfo In files
 
-            ' Entries keep only the file name, so subfolder paths are lost and every file lands at
-            ' the archive root.
-            entry = New ZipEntry(file.Name)
+            ' Entries keep only the file name, so every file lands at the archive root; a name
+            ' already taken keeps its path below the zipped folder instead.
+            Dim strEntryName As String = file.Name
+            If m_colEntryNames.Contains(strEntryName) Then strEntryName = file.FullName.Substring(SRootDir.Length + 1).Replace("\", "/")
+            m_colEntryNames.Add(strEntryName)
+            entry = New ZipEntry(strEntryName)
             entry.setMethod(ZipEntry.DEFLATED)
 
             zos.putNextEntry(entry)

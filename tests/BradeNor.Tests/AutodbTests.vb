@@ -7,9 +7,13 @@ Public Class AutodbTests
         Return New RUN("AUTODBPARTNER1", Utility_CONFIG.AUTODB_DISTINCT_PARTNERIDS("AUTODBPARTNER1"), "AUTODB")
     End Function
 
+    ' The new ad's car has no registration number, a Tiptronic gearbox (AUTODB's automatic) and a
+    ' seller whose contact has no private phone.
     <Fact>
     Public Sub Run_PublishesNewUpdateStopAndSold()
         TestEnv.FreshDealer()
+        TestEnv.Exec("UPDATE BilBrukt SET Regnr=NULL, Girtype=? WHERE ID=?", "Tiptronic", 1)
+        TestEnv.Exec("UPDATE Kunde SET TelefonPrivat=NULL WHERE ID=?", 101)
         Dim objRun As RUN = NewRun()
         objRun.CreateAndUploadFilesForPartner()
         Dim strZip As String = TestEnv.WaitForMarketResult("AUTODB")
@@ -20,6 +24,7 @@ Public Class AutodbTests
             Assert.Equal({"000008|Active", "000010|Active", "000011|Delete", "000012|Sold"},
                          xFeed.Elements("Ad").Select(Function(a) a.Element("Id").Value.Trim() & "|" & a.Element("Status").Value.Trim()).ToArray())
             Assert.Equal("000008_1.jpg", xFeed.Elements("Ad").First().Element("Graphics").Elements("Image").First().Attribute("Reference").Value)
+            Assert.Equal("2", xFeed.Elements("Ad").First().Element("Car").Element("Transmission").Attribute("id").Value)
             Using objImage As Drawing.Image = Drawing.Image.FromStream(objZip.GetEntry("000008_1.jpg").Open())
                 Assert.True(objImage.Width <= 800 AndAlso objImage.Height <= 600)
             End Using

@@ -94,6 +94,8 @@ Public Class ConfigTests
         Assert.Equal("skoda", Utility_ADS_GENERAL.GetValueFromXML("finn_ad", "/LEGALVALUES/CAR/CAR_MAKE/M[@name='Skoda']", "M", Nothing, True))
         Assert.Equal("red", Utility_ADS_GENERAL.GetValueFromXML("finn_ad", "/LEGALVALUES/CAR/CAR_EXTERIOR_COLOURMAIN/COLOURMAIN[@name='Rød']", "COLOURMAIN", Nothing, True))
         Assert.Equal("", Utility_ADS_GENERAL.GetValueFromXML("finn_ad", "/LEGALVALUES/CAR/CAR_MAKE/M[@name='Lada']", "M", Nothing, False))
+        Assert.Equal("Rød", Utility_ADS_GENERAL.GetValueFromXML("name", "/LEGALVALUES/CAR/CAR_EXTERIOR_COLOURMAIN/COLOURMAIN[@finn_ad='red']", "COLOURMAIN", Nothing, True))
+        Assert.Equal("", Utility_ADS_GENERAL.GetValueFromXML("id", "/LEGALVALUES/CAR/CAR_MAKE/M[@name='Skoda']", "M", "name='Lada'", False))
     End Sub
 
 End Class

@@ -48,4 +48,30 @@ Public Class FinnTests
         Assert.Equal(0L, CLng(TestEnv.Scalar("SELECT COUNT(*) FROM WebAd WHERE AnnonseHvor=? AND TilProsess=1", "FINN")))
     End Sub
 
+    ' The user reference is the internal nr and the seller's user name; a NULL Nr, a NULL
+    ' responsible seller or a missing car leaves those parts out.
+    <Fact>
+    Public Sub GetUserReference_LeavesOutWhatIsMissing()
+        TestEnv.FreshDealer()
+        TestEnv.Exec("UPDATE BilBrukt SET Nr=NULL, AnsvSelger=NULL WHERE ID=?", 1)
+        Using objConn As New OdbcConnection(Utility_CONFIG.CONN_STRING)
+            objConn.Open()
+            Assert.Equal("1002_kari", Utility_ADS_GENERAL.GetUserReference("2", objConn))
+            Assert.Equal("", Utility_ADS_GENERAL.GetUserReference("1", objConn))
+            Assert.Equal("", Utility_ADS_GENERAL.GetUserReference("99", objConn))
+        End Using
+    End Sub
+
+    ' With the registration tax included, a numeric TOTAL loses the tax, an empty tax counts as 0
+    ' and an empty TOTAL stays empty.
+    <Fact>
+    Public Sub RegistrationTaxIncluded_TakesTheTaxOutOfANumericTotal()
+        Dim objCar As New IADIFCARObject With {.TOTAL = "229000", .REGISTRATION = ""}
+        objCar.att_MOTOR_PRICE_REGISTRATIONTAX_INCLUDED = "yes"
+        Assert.Equal({"229000", "no"}, {objCar.TOTAL, objCar.att_MOTOR_PRICE_REGISTRATIONTAX_INCLUDED})
+        Dim objMC As New IADIFMCObject With {.TOTAL = "", .REGISTRATION = "4500"}
+        objMC.att_MOTOR_PRICE__REGISTRATIONTAX_INCLUDED = "yes"
+        Assert.Equal({"", "no"}, {objMC.TOTAL, objMC.att_MOTOR_PRICE__REGISTRATIONTAX_INCLUDED})
+    End Sub
+
 End Class

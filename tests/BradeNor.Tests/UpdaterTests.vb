@@ -7,9 +7,8 @@ Public Class UpdaterTests
     Private ReadOnly m_strUpdater As String = Utility_GENERAL.GetMyDir() & "\WebAdUpdate.exe"
     Private ReadOnly m_strNewVersion As String = Utility_GENERAL.GetMyDir() & "\NEWBradeNor.exe"
 
-    Private Function Update(ByVal p_strVersion As String, ByVal p_strLevel As String, Optional ByVal p_intLisensRev As Integer = 15) As String
+    Private Function Update(ByVal p_strVersion As String, ByVal p_strLevel As String) As String
         TestEnv.FreshDealer()
-        TestEnv.Exec("UPDATE Lisens SET Rev=?", p_intLisensRev)
         For Each strFile As String In {m_strUpdater, m_strNewVersion}
             If File.Exists(strFile) Then File.Delete(strFile)
         Next
@@ -24,15 +23,14 @@ Public Class UpdaterTests
         Return TestEnv.LogSince(lngMark)
     End Function
 
-    ' A newer version whose dealer-system level equals the Lisens row's is downloaded and the
-    ' updater is started with the company and both versions. VERSIONS.txt gives five characters
-    ' of the level, so the Lisens row here is 3.2.1.
+    ' A newer version whose dealer-system level equals the Lisens row's (3.2.15) is downloaded
+    ' and the updater is started with the company and both versions.
     <Fact>
     Public Sub NewerVersion_IsDownloadedAndTheUpdaterStarted()
         Dim strStarted As String = Path.Combine(TestEnv.RunFolder, "started.txt")
         If File.Exists(strStarted) Then File.Delete(strStarted)
 
-        Assert.Contains("Update is required and TB level is ok", Update("1.7.1", "3.2.1", 1))
+        Assert.Contains("Update is required and TB level is ok", Update("1.7.1", "3.2.15"))
 
         Assert.True(File.Exists(m_strNewVersion))
         Assert.True(TestEnv.WaitForFile(strStarted))
@@ -44,6 +42,7 @@ Public Class UpdaterTests
     <InlineData("1.6.9", "3.2.1", "Update is NOT required")>
     <InlineData("2.0.0", "3.3.0", "Update is required but TB level is NOT ok")>
     <InlineData("1.7.1", "4.0.0", "Update is required but TB level is NOT ok")>
+    <InlineData("1.10.0", "3.2.16", "Update is required but TB level is NOT ok")>
     Public Sub NoUpdate_WhenNotNewerOrLevelTooHigh(ByVal p_strVersion As String, ByVal p_strLevel As String, ByVal p_strLogged As String)
         Assert.Contains(p_strLogged, Update(p_strVersion, p_strLevel))
         Assert.False(File.Exists(m_strUpdater))
