@@ -41,9 +41,12 @@ Public Module Utility_ADS_FINN
             ' exception.
             Dim strSQLFINN As String = "UPDATE WebAdEvents SET TS=#" & Utility_DATABASE.GetTSForSql() & "# WHERE SYSTEM='FINN' AND TYPE='LastStatusUpdate'"
             Dim dbcmdFINN As OdbcCommand = New OdbcCommand(strSQLFINN, dbconn)
-            dbcmdFINN.ExecuteNonQuery()
+            Try
+                dbcmdFINN.ExecuteNonQuery()
+            Finally
+                dbconn.Close()
+            End Try
             dbcmdFINN = Nothing
-            dbconn.Close()
             dbconn = Nothing
         Catch ex As Exception
             Utility_LOG.Log("Exception in ProcessStatusXMLFiles", ex)

@@ -244,16 +244,18 @@ Public Module Utility_DATABASE
         Dim odbcCommand As New OdbcCommand(strSql, odbcConn)
         Dim odbcReader As OdbcDataReader = odbcCommand.ExecuteReader()
 
-        While odbcReader.Read()
-            ' AndAlso keeps CStr from ever being applied to DBNull. NULL and empty order numbers
-            ' are skipped.
-            If Not odbcReader.Item("OrdreNummer").Equals(DBNull.Value) AndAlso Not CStr(odbcReader.Item("OrdreNummer")) = "" Then
-                dict.Add(CStr(odbcReader.Item("OrdreNummer")), CInt(odbcReader.Item("WebAdID")))
-            End If
-        End While
-
-        odbcReader.Close()
-        odbcConn.Close()
+        Try
+            While odbcReader.Read()
+                ' AndAlso keeps CStr from ever being applied to DBNull. NULL and empty order numbers
+                ' are skipped.
+                If Not odbcReader.Item("OrdreNummer").Equals(DBNull.Value) AndAlso Not CStr(odbcReader.Item("OrdreNummer")) = "" Then
+                    dict.Add(CStr(odbcReader.Item("OrdreNummer")), CInt(odbcReader.Item("WebAdID")))
+                End If
+            End While
+        Finally
+            odbcReader.Close()
+            odbcConn.Close()
+        End Try
 
         odbcReader = Nothing
         odbcCommand = Nothing

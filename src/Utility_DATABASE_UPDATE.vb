@@ -266,11 +266,13 @@ Public Module Utility_DATABASE_UPDATE
             Dim objcommandInsertServiceRun As New OdbcCommand("INSERT INTO WebAdEvents(SYSTEM,TYPE) VALUES ('SERVICE','ServiceLastRun')", objConnection)
             Dim objcommandInsertFinnstUpdate As New OdbcCommand("INSERT INTO WebAdEvents(SYSTEM,TYPE) VALUES ('FINN','LastStatusUpdate')", objConnection)
 
-            objcommandTableCreate.ExecuteNonQuery()
-            objcommandInsertServiceRun.ExecuteNonQuery()
-            objcommandInsertFinnstUpdate.ExecuteNonQuery()
-
-            objConnection.Close()
+            Try
+                objcommandTableCreate.ExecuteNonQuery()
+                objcommandInsertServiceRun.ExecuteNonQuery()
+                objcommandInsertFinnstUpdate.ExecuteNonQuery()
+            Finally
+                objConnection.Close()
+            End Try
 
             objConnection = Nothing
             objcommandInsertServiceRun = Nothing
@@ -310,9 +312,11 @@ Public Module Utility_DATABASE_UPDATE
 
             Dim objcommandTableCreate As New OdbcCommand(strSql, objConnection)
 
-            objcommandTableCreate.ExecuteNonQuery()
-
-            objConnection.Close()
+            Try
+                objcommandTableCreate.ExecuteNonQuery()
+            Finally
+                objConnection.Close()
+            End Try
 
             objConnection = Nothing
             objcommandTableCreate = Nothing
