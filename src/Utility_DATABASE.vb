@@ -207,7 +207,7 @@ Public Module Utility_DATABASE
 
         ' Access date literals are delimited by #. The value is the given time in the form
         ' yyyy-MM-dd HH:mm, without seconds.
-        Dim strSql As String = "UPDATE WebAdEvents SET TS=#" & p_dtNow.ToString("yyyy-MM-dd HH:mm", Globalization.CultureInfo.InvariantCulture) & "# WHERE System='Service' AND Type='ServiceLastRun'"
+        Dim strSql As String = "UPDATE WebAdEvents SET TS=#" & GetTSForSql(p_dtNow) & "# WHERE System='Service' AND Type='ServiceLastRun'"
 
         Dim odbcCommand As New OdbcCommand(strSql, odbcConn)
         odbcCommand.ExecuteNonQuery()
@@ -219,8 +219,11 @@ Public Module Utility_DATABASE
     End Sub
 
     Public Function GetTSForSql() As String
+        Return GetTSForSql(DateTime.Now())
+    End Function
 
-        Dim dtNow As DateTime = DateTime.Now()
+    Public Function GetTSForSql(ByVal dtNow As DateTime) As String
+
         Dim strTime As String
 
         strTime = dtNow.Year.ToString() & "-" & AddZeroIfNeeded(dtNow.Month) & "-" & AddZeroIfNeeded(dtNow.Day) & " " & AddZeroIfNeeded(dtNow.Hour) & ":" & AddZeroIfNeeded(dtNow.Minute)
