@@ -1,5 +1,6 @@
 ''' <summary>
-''' Job 6 through RUN("AUTODB") as the worker joins it, on the sample dealer and the stand-ins.
+''' Publishing to AUTODB through RUN("AUTODB") as the worker joins it, on the sample dealer and
+''' the stand-ins.
 ''' </summary>
 Public Class AutodbTests
 

@@ -1,9 +1,9 @@
 ''' <summary>
-''' Jobs 2, 3 and 4: finding the database, upgrading its schema and loading the settings.
+''' Finding the database, upgrading its schema and loading the settings.
 ''' </summary>
 Public Class ConfigTests
 
-    ' Job 2: config.xml two folders above the program folder names the dealer folder under the unc
+    ' config.xml two folders above the program folder names the dealer folder under the unc
     ' element called Belvevo, and the connection string opens the database under either spelling.
     <Fact>
     Public Sub SetUNCPathAndConnString_FindsConfigAndDatabase()
@@ -30,7 +30,7 @@ Public Class ConfigTests
         End Try
     End Sub
 
-    ' Job 3: an old database gets the 1.5.5, 1.5.7 and 1.5.9 steps; a second run changes nothing.
+    ' An old database gets the 1.5.5, 1.5.7 and 1.5.9 steps; a second run changes nothing.
     <Fact>
     Public Sub UpdateDBSchema_UpgradesAnOldDatabaseOnce()
         TestEnv.FreshDealer()
@@ -59,7 +59,7 @@ Public Class ConfigTests
         Assert.Equal("1", TestEnv.Scalar("SELECT Verdi FROM WebAdConfig WHERE Gjelder=? AND Navn=?", "COMMON", "SLEEP_WAIT_RESULT"))
     End Sub
 
-    ' Job 4: settings, DEFAULT fallback, company name, and partner ids without and with departments.
+    ' Settings, DEFAULT fallback, company name, and partner ids without and with departments.
     <Fact>
     Public Sub Refresh_LoadsSettingsPartnersAndCompany()
         TestEnv.FreshDealer()
@@ -85,7 +85,7 @@ Public Class ConfigTests
         Assert.Equal("P1_P2", Utility_CONFIG.Log_FINN_partnerids)
     End Sub
 
-    ' Job 5: the legal values come from the maker's site and the lookups answer.
+    ' The legal values come from the maker's site and the lookups answer.
     <Fact>
     Public Sub DownloadAndTestLegalXML_LoadsTheLegalValues()
         TestEnv.FreshDealer()

@@ -1,5 +1,6 @@
 ''' <summary>
-''' Job 7 through RUN("FINN") as the worker joins it, on the sample dealer and the stand-ins.
+''' Publishing to FINN through RUN("FINN") as the worker joins it, on the sample dealer and
+''' the stand-ins.
 ''' </summary>
 Public Class FinnTests
 

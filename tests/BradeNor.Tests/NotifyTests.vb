@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 14 through a caller of the first commit: ResultDBUpdate notifies Belvevo when the web
+''' Notices through a caller of the first commit: ResultDBUpdate notifies Belvevo when the web
 ''' number is not a number.
 ''' </summary>
 Public Class NotifyTests

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Jobs 1, 10, 11 and 13: the service, the worker's pass, the daily tasks and the control program,
+''' The service, the worker's pass, the daily tasks and the control program,
 ''' as the service joins them.
 ''' </summary>
 Public Class ServiceTests
@@ -23,7 +23,7 @@ Public Class ServiceTests
         TestEnv.Exec("UPDATE WebAdConfig SET Verdi=? WHERE Gjelder=? AND Navn=?", p_strVerdi, p_strGjelder, p_strNavn)
     End Sub
 
-    ' Job 1: OnStart runs the startup tasks and the loop on the worker's thread; OnStop ends it.
+    ' OnStart runs the startup tasks and the loop on the worker's thread; OnStop ends it.
     <Fact>
     Public Sub Service_StartsTheWorkerAndStopsIt()
         TestEnv.FreshDealer()
@@ -46,7 +46,7 @@ Public Class ServiceTests
         Assert.Equal("", Utility_CONFIG.CONFIG_RET_BLANK("COMMON.SLEEP_MAIN_RUN"))
     End Sub
 
-    ' Job 10: a pass stamps its run, skips a disabled and an unreachable marketplace, publishes to
+    ' A pass stamps its run, skips a disabled and an unreachable marketplace, publishes to
     ' the third, waits for and records its results, then sleeps with the sleep file present.
     <Fact>
     Public Sub Worker_OnePassPublishesWaitsAndSleeps()
@@ -85,7 +85,7 @@ Public Class ServiceTests
         GetType(Utility_SERVICE).GetField(p_strField, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, p_dtValue)
     End Sub
 
-    ' Job 11: the daily tasks wait for COMMON.UPDATE_ADS_DAILY_TIME, then queue every active ad
+    ' The daily tasks wait for COMMON.UPDATE_ADS_DAILY_TIME, then queue every active ad
     ' (ZETT with its pictures), delete old process files, reload the legal values and notify.
     <Fact>
     Public Sub CheckDailyTasks_RunsOnceTheDailyTimeHasCome()
@@ -117,7 +117,7 @@ Public Class ServiceTests
         Assert.Contains("Running daily task", TestEnv.LogSince(lngMark))
     End Sub
 
-    ' Job 11: at 23:30 the FINN statistics are fetched.
+    ' At 23:30 the FINN statistics are fetched.
     <Fact>
     Public Sub CheckDailyTasksEndOfDay_FetchesFinnStatistics()
         TestEnv.FreshDealer()
@@ -154,7 +154,7 @@ Public Class ServiceTests
         Return False
     End Function
 
-    ' Job 13: a running control program is stopped, the latest is downloaded and started with the
+    ' A running control program is stopped, the latest is downloaded and started with the
     ' customer number.
     <Fact>
     Public Sub ControlProgram_IsStoppedReplacedAndStarted()
@@ -172,7 +172,7 @@ Public Class ServiceTests
         Utility_SERVICE.StopControlProcessIfRunning()
     End Sub
 
-    ' Job 13: the fallback starts the control program that is there, unless one already runs.
+    ' The fallback starts the control program that is there, unless one already runs.
     <Fact>
     Public Sub StartExistingSCIfNotRunning_StartsOnlyWhenNoneRuns()
         TestEnv.FreshDealer()

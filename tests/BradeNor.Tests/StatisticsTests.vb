@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 9: FINN's view statistics per partner into WebAdStatus.
+''' FINN's view statistics per partner into WebAdStatus.
 ''' </summary>
 Public Class StatisticsTests
 

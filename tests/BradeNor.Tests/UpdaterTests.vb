@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 12: the service updates itself from VERSIONS.txt on the maker's site.
+''' The service updates itself from VERSIONS.txt on the maker's site.
 ''' </summary>
 Public Class UpdaterTests
 

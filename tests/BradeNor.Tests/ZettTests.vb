@@ -1,5 +1,5 @@
 ''' <summary>
-''' Job 8: RUN with "ZETT" (ZETT_A) on the sample dealer and the stand-ins. The sample's ZETT ads:
+''' RUN with "ZETT" (ZETT_A) on the sample dealer and the stand-ins. The sample's ZETT ads:
 ''' 13 car, 14 motorcycle, 15 boat, 16 caravan (all new, pictures changed), 17 update, 18 stop,
 ''' 19 sold.
 ''' </summary>

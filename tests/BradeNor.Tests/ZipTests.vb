@@ -1,6 +1,6 @@
 Public Class ZipTests
 
-    ' Job 15: the zip lands beside the folder and holds each file at its root, with its bytes; a
+    ' The zip lands beside the folder and holds each file at its root, with its bytes; a
     ' name already taken there keeps its subfolder.
     <Fact>
     Public Sub CreateZipFile_ZipsFolderFilesAtTheRoot()
