@@ -17,9 +17,9 @@ Public Class AUTODB_A
     ''' </summary>
     Dim m_xmlElements As List(Of XElement)
 
-    Public Sub New(ByVal p_strParnerId As String, ByVal p_listPartnerNr As List(Of String))
+    Public Sub New(ByVal p_strPartnerId As String, ByVal p_listPartnerNr As List(Of String))
 
-        MyBase.New("AUTODB", "adftpuser", p_strParnerId, p_listPartnerNr)
+        MyBase.New("AUTODB", "adftpuser", p_strPartnerId, p_listPartnerNr)
         m_xmlElements = New List(Of XElement)
 
     End Sub
@@ -473,7 +473,7 @@ Public Class AUTODB_A
             Dim _Fuel As XName = "Fuel"
             Dim _Transmission As XName = "Transmission"
             Dim _WheelDrive As XName = "WheelDrive"
-            Dim _Weigth As XName = "Weight"
+            Dim _Weight As XName = "Weight"
             Dim _YearModel As XName = "YearModel"
             Dim _FirstRegistration As XName = "FirstRegistration"
             Dim _RegNumber As XName = "RegNumber"
@@ -606,7 +606,7 @@ Public Class AUTODB_A
                            <<%= _WheelDrive %> <%= _Finn_ID %>=<%= .WheelDriveId %>>
                                <%= .WheelDrive %>
                            </>
-                           <<%= _Weigth %>>
+                           <<%= _Weight %>>
                                <%= .Weight %>
                            </>
                            <<%= _YearModel %>>

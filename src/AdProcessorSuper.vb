@@ -25,10 +25,10 @@ Public Class AdProcessorSuper
     ''' partner: provider BELVEVO-&lt;marketplace&gt;, the FTP account and server, the run stamp, the
     ''' publish folder and the database connection.
     ''' </summary>
-    Protected Sub New(ByVal p_strWhere As String, ByVal p_strFTPUser As String, ByVal p_strParnerId As String, ByVal p_listPartnerNr As List(Of String))
+    Protected Sub New(ByVal p_strWhere As String, ByVal p_strFTPUser As String, ByVal p_strPartnerId As String, ByVal p_listPartnerNr As List(Of String))
 
         m_strProvider = "BELVEVO-" & p_strWhere
-        m_strPartnerId = p_strParnerId.ToUpper()
+        m_strPartnerId = p_strPartnerId.ToUpper()
         m_listPartnerNr = p_listPartnerNr
 
         'FTP

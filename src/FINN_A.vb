@@ -7,9 +7,9 @@
 Public Class FINN_A
     Inherits AdProcessorSuper
 
-    Public Sub New(ByVal p_strParnerId As String, ByVal p_listPartnerNr As List(Of String))
+    Public Sub New(ByVal p_strPartnerId As String, ByVal p_listPartnerNr As List(Of String))
 
-        MyBase.New("FINN", "finnftpuser", p_strParnerId, p_listPartnerNr)
+        MyBase.New("FINN", "finnftpuser", p_strPartnerId, p_listPartnerNr)
 
     End Sub
 

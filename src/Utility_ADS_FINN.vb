@@ -80,7 +80,7 @@ Public Module Utility_ADS_FINN
             ' update below finds the new row by ORDERNO plus this TS.
             Dim strTs As String = Utility_DATABASE.GetTSForSql()
             ' Maps ORDERNO to the CarWEBAvd ID of active ads. Ads not in it get no WEBADID.
-            Dim dicKeyValuesOrdernumIdTable As Dictionary(Of String, Integer) = Utility_DATABASE.GetOrdererNumIdMapForActiveAds()
+            Dim dicKeyValuesOrdernumIdTable As Dictionary(Of String, Integer) = Utility_DATABASE.GetOrderNumIdMapForActiveAds()
 
             Dim odbcConnection As OdbcConnection = New OdbcConnection(Utility_CONFIG.CONN_STRING)
             odbcConnection.Open()

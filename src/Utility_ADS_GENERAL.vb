@@ -124,36 +124,36 @@ Public Module Utility_ADS_GENERAL
     ''' Ids of 100000 and above come back as their plain digits with no padding.
     ''' </summary>
     <DebuggerStepThrough()> _
-    Public Function CalculateWebNumFromWebID(ByVal p_nWedAdID As Int32) As String
+    Public Function CalculateWebNumFromWebID(ByVal p_nWebAdID As Int32) As String
 
         Dim l_strWebNum As String = ""
-        l_strWebNum = p_nWedAdID
+        l_strWebNum = p_nWebAdID
 
         ''''''''''''''''''''''''''''''''''''''''''''''''
         'Introdusert februar 2009 ifm AutoTrader done
         'This is done to make sure that each number for each car is unique
         'This is important when a customer have two "equal cars".
-        If p_nWedAdID < 10 Then
+        If p_nWebAdID < 10 Then
             l_strWebNum = "00000" & l_strWebNum
             Return l_strWebNum
         End If
 
-        If p_nWedAdID < 100 Then
+        If p_nWebAdID < 100 Then
             l_strWebNum = "0000" & l_strWebNum
             Return l_strWebNum
         End If
 
-        If p_nWedAdID < 1000 Then
+        If p_nWebAdID < 1000 Then
             l_strWebNum = "000" & l_strWebNum
             Return l_strWebNum
         End If
 
-        If p_nWedAdID < 10000 Then
+        If p_nWebAdID < 10000 Then
             l_strWebNum = "00" & l_strWebNum
             Return l_strWebNum
         End If
 
-        If p_nWedAdID < 100000 Then
+        If p_nWebAdID < 100000 Then
             l_strWebNum = "0" & l_strWebNum
             Return l_strWebNum
         End If
@@ -583,15 +583,15 @@ Public Module Utility_ADS_GENERAL
     ''' <summary>
     ''' Get values from XML file stored in a dictionary
     ''' </summary>
-    ''' <param name="p_strFieldToRetrive"></param>
+    ''' <param name="p_strFieldToRetrieve"></param>
     ''' <param name="p_strXpathRootQuery"></param>
     ''' <param name="p_strTableNameToGetFieldFrom"></param>
     ''' <returns></returns>
     ''' <remarks></remarks>
-    Public Function GetValueFromXML(ByVal p_strFieldToRetrive As String, _
+    Public Function GetValueFromXML(ByVal p_strFieldToRetrieve As String, _
                                     ByVal p_strXpathRootQuery As String, _
                                     ByVal p_strTableNameToGetFieldFrom As String, _
-                                    Optional ByVal p_strCritera As String = Nothing, _
+                                    Optional ByVal p_strCriteria As String = Nothing, _
                                     Optional ByVal bShouldLog As Boolean = True) As String
 
         Dim l_strReturnValue As String = ""
@@ -622,15 +622,15 @@ Public Module Utility_ADS_GENERAL
 
             ' In Visual Basic, comparing a string with Nothing treats Nothing as "", so an empty
             ' criterion also takes the unfiltered branch.
-            If p_strCritera <> Nothing Then
-                l_dr = myDS.Tables(p_strTableNameToGetFieldFrom).Select(p_strCritera)
+            If p_strCriteria <> Nothing Then
+                l_dr = myDS.Tables(p_strTableNameToGetFieldFrom).Select(p_strCriteria)
             Else
                 l_dr = myDS.Tables(p_strTableNameToGetFieldFrom).Select()
             End If
 
             ' The first row of the selection wins, and no row gives "". The criterion uses
             ' DataTable.Select filter syntax, not XPath.
-            If l_dr.Length > 0 Then l_strReturnValue = CStr(l_dr(0).Item(p_strFieldToRetrive))
+            If l_dr.Length > 0 Then l_strReturnValue = CStr(l_dr(0).Item(p_strFieldToRetrieve))
 
         End If
 

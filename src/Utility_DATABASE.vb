@@ -236,7 +236,7 @@ Public Module Utility_DATABASE
     ''' Maps order number to WebAdID for active ads. A repeated order number makes Dictionary.Add
     ''' throw ArgumentException and ends the call.
     ''' </summary>
-    Public Function GetOrdererNumIdMapForActiveAds() As Dictionary(Of String, Integer)
+    Public Function GetOrderNumIdMapForActiveAds() As Dictionary(Of String, Integer)
 
         Dim dict As New Dictionary(Of String, Integer)
         Dim odbcConn As New OdbcConnection(CONN_STRING)

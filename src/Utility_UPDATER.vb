@@ -92,19 +92,19 @@ Public Module Utility_UPDATER
     Private Function IsUpdateRequired(ByVal strExistingVersionNumber As String, ByVal strNewVersionNumber As String) As Boolean
         Dim blnIsUpdateRequired As Boolean = False
 
-        Dim arrExistingStrVersionNumber(), arrNewsStrVersionNumber() As String
+        Dim arrExistingStrVersionNumber(), arrNewStrVersionNumber() As String
 
         arrExistingStrVersionNumber = strExistingVersionNumber.Split(".")
-        arrNewsStrVersionNumber = strNewVersionNumber.Split(".")
+        arrNewStrVersionNumber = strNewVersionNumber.Split(".")
         Dim intExistingMajor, intExistingMinor, intExistingRev, intNewMajor, intNewMinor, intNewRev As Integer
 
         intExistingMajor = CInt(arrExistingStrVersionNumber(0))
         intExistingMinor = CInt(arrExistingStrVersionNumber(1))
         intExistingRev = CInt(arrExistingStrVersionNumber(2))
 
-        intNewMajor = CInt(arrNewsStrVersionNumber(0))
-        intNewMinor = CInt(arrNewsStrVersionNumber(1))
-        intNewRev = CInt(arrNewsStrVersionNumber(2))
+        intNewMajor = CInt(arrNewStrVersionNumber(0))
+        intNewMinor = CInt(arrNewStrVersionNumber(1))
+        intNewRev = CInt(arrNewStrVersionNumber(2))
 
         If intNewMajor > intExistingMajor Then
             blnIsUpdateRequired = True

@@ -13,9 +13,9 @@ Public Class ZETT_A
     ''' </summary>
     Dim m_xmlElements As List(Of XElement)
 
-    Public Sub New(ByVal p_strParnerId As String, ByVal p_listPartnerNr As List(Of String))
+    Public Sub New(ByVal p_strPartnerId As String, ByVal p_listPartnerNr As List(Of String))
 
-        MyBase.New("ZETT", "zettftpuser", p_strParnerId, p_listPartnerNr)
+        MyBase.New("ZETT", "zettftpuser", p_strPartnerId, p_listPartnerNr)
         m_xmlElements = New List(Of XElement)
 
     End Sub
