@@ -79,7 +79,7 @@ Public Class AUTODB_A
 
                     ' Returns "" when the vehicle row is missing, which matches none of the
                     ' branches below.
-                    Dim adType As String = CheckAdTypeAUTODB(nBilID)
+                    Dim adType As String = CheckAdType(nBilID)
                     Log("------------AUTODB Prosessing WebAdID:" & nWebAdID & " BilID:" & nBilID & " Regnr:" & strRegNo & " Intern:" & strInternalNo & " " & GetTypeDescription(adType))
 
                     ' Selected and not published gives a new ad, and published but not selected
@@ -138,8 +138,8 @@ Public Class AUTODB_A
 
             Dim strXmlFilename As String = m_strProvider & "_" & m_strPartnerId & "_" & m_strTodayFilenameFormat & ".xml"
             Dim strFileToSave As String = Nothing
-            Dim strTest As String = Nothing
-            Dim strBase64edString As String = Nothing
+            Dim strFileText As String = Nothing
+            Dim strEncodedString As String = Nothing
 
             Dim xDocument As XElement = Nothing
 
@@ -165,19 +165,19 @@ Public Class AUTODB_A
             Next
 
             strFileToSave = xDocument.ToString
-            strBase64edString = EncodeStringToWeb(strFileToSave)
+            strEncodedString = EncodeStringToWeb(strFileToSave)
             ' The declaration is prepended as text because XElement.ToString leaves it out.
-            strTest = "<?xml version=""1.0"" encoding=""iso-8859-1""?>" & Environment.NewLine & strBase64edString
+            strFileText = "<?xml version=""1.0"" encoding=""iso-8859-1""?>" & Environment.NewLine & strEncodedString
             ' Applied after EncodeStringToWeb, so every "&amp;" in its output becomes a bare "&"
             ' in the file.
-            strTest = strTest.Replace("&amp;", "&")
+            strFileText = strFileText.Replace("&amp;", "&")
 
             ' write xml to file
             If Not Directory.Exists(m_strBaseDirectoryPath & "\") Then
                 Directory.CreateDirectory(m_strBaseDirectoryPath & "\")
             End If
             ' False overwrites a feed written earlier with the same stamp.
-            My.Computer.FileSystem.WriteAllText(m_strXmlFolderPath & strXmlFilename, strTest, False)
+            My.Computer.FileSystem.WriteAllText(m_strXmlFolderPath & strXmlFilename, strFileText, False)
 
 
         Else
@@ -458,7 +458,7 @@ Public Class AUTODB_A
             Dim _Web As XName = "Web"
 
             Dim _Car As XName = "Car"
-            Dim _Finn_ID As XName = "id"
+            Dim _Id As XName = "id"
             Dim _Body As XName = "Body"
             Dim _Make As XName = "Make"
             Dim _Model As XName = "Model"
@@ -561,22 +561,22 @@ Public Class AUTODB_A
                            </>
                        </>
                        <<%= _Car %>>
-                           <<%= _Type %> <%= _Finn_ID %>=<%= .TypeId %>>
+                           <<%= _Type %> <%= _Id %>=<%= .TypeId %>>
                                <%= .Type %>
                            </>
-                           <<%= _Body %> <%= _Finn_ID %>=<%= .BodyId %>>
+                           <<%= _Body %> <%= _Id %>=<%= .BodyId %>>
                                <%= .Body %>
                            </>
-                           <<%= _Make %> <%= _Finn_ID %>=<%= .MakeId %>>
+                           <<%= _Make %> <%= _Id %>=<%= .MakeId %>>
                                <%= .Make %>
                            </>
-                           <<%= _Model %> <%= _Finn_ID %>=<%= .ModelId %>>
+                           <<%= _Model %> <%= _Id %>=<%= .ModelId %>>
                                <%= .Model %>
                            </>
                            <<%= _Specification %>>
                                <%= .Specification %>
                            </>
-                           <<%= _Colour %> <%= _Finn_ID %>=<%= .ColourId %>>
+                           <<%= _Colour %> <%= _Id %>=<%= .ColourId %>>
                                <%= .Colour %>
                            </>
                            <<%= _ColourName %>>
@@ -597,13 +597,13 @@ Public Class AUTODB_A
                            <<%= _EngineVolume %>>
                                <%= .EngineVolume %>
                            </>
-                           <<%= _Fuel %> <%= _Finn_ID %>=<%= .FuelId %>>
+                           <<%= _Fuel %> <%= _Id %>=<%= .FuelId %>>
                                <%= .Fuel %>
                            </>
-                           <<%= _Transmission %> <%= _Finn_ID %>=<%= .TransmissionId %>>
+                           <<%= _Transmission %> <%= _Id %>=<%= .TransmissionId %>>
                                <%= .Transmission %>
                            </>
-                           <<%= _WheelDrive %> <%= _Finn_ID %>=<%= .WheelDriveId %>>
+                           <<%= _WheelDrive %> <%= _Id %>=<%= .WheelDriveId %>>
                                <%= .WheelDrive %>
                            </>
                            <<%= _Weight %>>

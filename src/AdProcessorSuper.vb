@@ -377,7 +377,7 @@ Public Class AdProcessorSuper
     End Function
 
     <System.Diagnostics.DebuggerStepThroughAttribute()> _
-    Protected Function CheckAdTypeAUTODB(ByVal p_nBilId As Integer) As String
+    Protected Function CheckAdType(ByVal p_nBilId As Integer) As String
 
         Dim value As String
         Dim strSqlText As String = "SELECT Kjoretoy FROM BilBrukt where ID=" & p_nBilId.ToString

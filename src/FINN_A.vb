@@ -31,7 +31,7 @@ Public Class FINN_A
             Dim bAdSelected As Boolean = IsAdSelected(objRow)
             Dim nWebAdID As Integer = CType(objRow("WebAdID"), Integer)
             Dim nBilID As Integer = CType(objRow("BilID"), Integer)
-            Dim adType As String = CheckAdTypeAUTODB(nBilID)
+            Dim adType As String = CheckAdType(nBilID)
             Log("------------FINN Prosessing WebAdID:" & nWebAdID & " BilID:" & nBilID & " " & adType)
 
             Dim objWebAdUpdate As New Ad

@@ -84,23 +84,23 @@ Public Module Utility_ADS_DEPARTMENTS
                 strPartnerIDConf = "ZETT.PARTNERID"
         End Select
         If blnUse Then
-            Dim objCMD_2 As OdbcCommand
-            Dim objR_2 As OdbcDataReader
-            Dim strSQL_2 As String = "SELECT Nr," & strPartnerIDColumn & " from CarWEBAvd"
-            objCMD_2 = New OdbcCommand(strSQL_2, p_conn)
-            objR_2 = objCMD_2.ExecuteReader()
-            While objR_2.Read
-                If objR_2.Item(strPartnerIDColumn).Equals(System.DBNull.Value) Then
-                ElseIf CStr(objR_2.Item(strPartnerIDColumn)) = "" Then
+            Dim objCommand As OdbcCommand
+            Dim objReader As OdbcDataReader
+            Dim strSQL As String = "SELECT Nr," & strPartnerIDColumn & " from CarWEBAvd"
+            objCommand = New OdbcCommand(strSQL, p_conn)
+            objReader = objCommand.ExecuteReader()
+            While objReader.Read
+                If objReader.Item(strPartnerIDColumn).Equals(System.DBNull.Value) Then
+                ElseIf CStr(objReader.Item(strPartnerIDColumn)) = "" Then
                 Else
                     ' Dictionary.Add throws on a duplicate key, so this relies on Nr being
                     ' unique in CarWEBAvd. Rows with a null or empty partner ID are skipped.
-                    conf.Add(CStr(objR_2.Item("Nr")), CStr(objR_2.Item(strPartnerIDColumn)))
+                    conf.Add(CStr(objReader.Item("Nr")), CStr(objReader.Item(strPartnerIDColumn)))
                 End If
             End While
-            objR_2.Close()
-            objR_2 = Nothing
-            objCMD_2 = Nothing
+            objReader.Close()
+            objReader = Nothing
+            objCommand = Nothing
         Else
             conf.Add("NO_DEPARTMENTS", Utility_CONFIG.CONFIG(strPartnerIDConf))
         End If

@@ -94,9 +94,9 @@ Public Module Utility_ADS_FINN
             ' node or a non-numeric count throws and stops the remaining objects and partners.
             Dim nlAds As XmlNodeList = xmlDoc.SelectNodes("/IAD.IF.STATUS/OBJECT")
             For Each xn As XmlNode In nlAds
-                Dim xnStatistics As XmlNode = xn.SelectSingleNode("ORDERNO")
+                Dim xnOrderno As XmlNode = xn.SelectSingleNode("ORDERNO")
                 Dim xnCounter As XmlNode = xn.SelectSingleNode("COUNTER")
-                Dim strOrderno As String = xnStatistics.InnerText
+                Dim strOrderno As String = xnOrderno.InnerText
                 'No problems with using Orderno as key "1F for SS8" has Orderno "24", id 24 and departmentid "11" or something.
                 Dim strAntallVisninger As String = xnCounter.SelectSingleNode("NO_OF_VIEWINGS").InnerText
                 Dim strAntallEpost As String = xnCounter.SelectSingleNode("NO_OF_EMAILS").InnerText

@@ -406,15 +406,15 @@ Public Module Utility_ADS_GENERAL
         Dim l_Cmd As OdbcCommand = New OdbcCommand(l_strSQL, p_conn)
         Dim l_reader As OdbcDataReader = l_Cmd.ExecuteReader
 
-        Dim l_bIsSoldSoldSold As Boolean = False
+        Dim l_bIsSold As Boolean = False
 
         While l_reader.Read
 
             ' Only the text "True" counts as sold. A missing row or a null value gives False.
             If l_reader("Solgt").ToString = "True" Then
-                l_bIsSoldSoldSold = True
+                l_bIsSold = True
             Else
-                l_bIsSoldSoldSold = False
+                l_bIsSold = False
             End If
 
         End While
@@ -423,7 +423,7 @@ Public Module Utility_ADS_GENERAL
         l_reader = Nothing
         l_Cmd = Nothing
 
-        Return l_bIsSoldSoldSold
+        Return l_bIsSold
 
     End Function
 

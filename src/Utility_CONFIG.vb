@@ -455,7 +455,7 @@ Public Module Utility_CONFIG
 
         Dim strFilename As String = ""
         Dim bExists As Boolean
-        Dim strTime As Date
+        Dim dtTime As Date
 
         If File.Exists(m_UNC_PATH & "\Belvevo.mdb") Then
             strFilename = "\Belvevo.mdb"
@@ -464,8 +464,8 @@ Public Module Utility_CONFIG
         Else
             bExists = False
             While bExists = False
-                strTime = DateTime.Now
-                My.Computer.FileSystem.WriteAllText(GetMyDir() & "\MDB_NOT_FOUND.txt", strTime.ToString & " Sleep for 10 then try to connect again.." & vbCrLf & vbCrLf, True)
+                dtTime = DateTime.Now
+                My.Computer.FileSystem.WriteAllText(GetMyDir() & "\MDB_NOT_FOUND.txt", dtTime.ToString & " Sleep for 10 then try to connect again.." & vbCrLf & vbCrLf, True)
                 SleepMinutes(10)
                 If File.Exists(m_UNC_PATH & "\Belvevo.mdb") Then
                     strFilename = "\Belvevo.mdb"

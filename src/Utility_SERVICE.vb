@@ -88,19 +88,19 @@ Public Module Utility_SERVICE
         ' Burde være OK å lese bare en gang siden kan de være store filer
         If m_dtNextDailyRun = Nothing Then
 
-            Dim CONFIG As String
+            Dim strRunTime As String
 
-            CONFIG = Utility_CONFIG.CONFIG("COMMON.UPDATE_ADS_DAILY_TIME")
+            strRunTime = Utility_CONFIG.CONFIG("COMMON.UPDATE_ADS_DAILY_TIME")
 
-            If CONFIG = "" Then
-                CONFIG = "1800"
+            If strRunTime = "" Then
+                strRunTime = "1800"
             End If
 
             Dim intHour As Integer
             Dim intMinute As Integer
 
-            intHour = CInt(CONFIG.Substring(0, 2))
-            intMinute = CInt(CONFIG.Substring(2, 2))
+            intHour = CInt(strRunTime.Substring(0, 2))
+            intMinute = CInt(strRunTime.Substring(2, 2))
 
             Dim dtDailyRunTime As DateTime
             dtDailyRunTime = New DateTime(dtNow.Year, dtNow.Month, dtNow.Day, intHour, intMinute, dtNow.Second)
@@ -153,15 +153,15 @@ Public Module Utility_SERVICE
         ' Burde være OK å lese bare en gang siden kan de være store filer
         If m_dtNextEndOfDayRun = Nothing Then
 
-            Dim CONFIG As String
+            Dim strRunTime As String
 
-            CONFIG = "2330"
+            strRunTime = "2330"
 
             Dim intHour As Integer
             Dim intMinute As Integer
 
-            intHour = CInt(CONFIG.Substring(0, 2))
-            intMinute = CInt(CONFIG.Substring(2, 2))
+            intHour = CInt(strRunTime.Substring(0, 2))
+            intMinute = CInt(strRunTime.Substring(2, 2))
 
             Dim dtDailyRunTime As DateTime
             dtDailyRunTime = New DateTime(dtNow.Year, dtNow.Month, dtNow.Day, intHour, intMinute, dtNow.Second)
@@ -212,8 +212,8 @@ Public Module Utility_SERVICE
         Dim strProcessAutodbResultDir As String = Utility_CONFIG.UNC_PATH & "\WEBIntegrasjon\ProcessAUTODB\Result"
 
         ' Slett Zett filer
-        Dim strProcessOtherPublishDir As String = Utility_CONFIG.UNC_PATH & "\WEBIntegrasjon\ProcessZETT\Publish"
-        Dim strProcessOtherResultDir As String = Utility_CONFIG.UNC_PATH & "\WEBIntegrasjon\ProcessZETT\Result"
+        Dim strProcessZettPublishDir As String = Utility_CONFIG.UNC_PATH & "\WEBIntegrasjon\ProcessZETT\Publish"
+        Dim strProcessZettResultDir As String = Utility_CONFIG.UNC_PATH & "\WEBIntegrasjon\ProcessZETT\Result"
         ' Slett Finn filer
         ClearDirectory(strProcessFinnPublishDir)
         ClearDirectory(strProcessFinnResultDir)
@@ -223,8 +223,8 @@ Public Module Utility_SERVICE
         ClearDirectory(strProcessAutodbResultDir)
 
         ' Slett Zett filer
-        ClearDirectory(strProcessOtherPublishDir)
-        ClearDirectory(strProcessOtherResultDir)
+        ClearDirectory(strProcessZettPublishDir)
+        ClearDirectory(strProcessZettResultDir)
 
     End Sub
 

@@ -218,11 +218,11 @@ Public Class Worker
                 '---if FINN checks OK on firstrun then continue
                 If FagTjener_Finn_TestOK Then
 
-                    For Each i_strPartnerId As KeyValuePair(Of String, List(Of String)) In Utility_CONFIG.FINN_DISTINCT_PARTNERIDS
+                    For Each i_kvpPartner As KeyValuePair(Of String, List(Of String)) In Utility_CONFIG.FINN_DISTINCT_PARTNERIDS
 
-                        Utility_LOG.Log("--------FINN:  Adding run object for partner:" & i_strPartnerId.Key, Nothing)
+                        Utility_LOG.Log("--------FINN:  Adding run object for partner:" & i_kvpPartner.Key, Nothing)
 
-                        Dim o_objRun As New RUN(i_strPartnerId.Key, i_strPartnerId.Value, "FINN")
+                        Dim o_objRun As New RUN(i_kvpPartner.Key, i_kvpPartner.Value, "FINN")
 
                         l_listADRUNS.Add(o_objRun)
 
@@ -248,11 +248,11 @@ Public Class Worker
                 '---if AUTODB checks OK on firstrun then continue
                 If FagTjener_AutoDb_TestOK Then
 
-                    For Each i_strPartnerId As KeyValuePair(Of String, List(Of String)) In Utility_CONFIG.AUTODB_DISTINCT_PARTNERIDS
+                    For Each i_kvpPartner As KeyValuePair(Of String, List(Of String)) In Utility_CONFIG.AUTODB_DISTINCT_PARTNERIDS
 
-                        Utility_LOG.Log("--------AUTODB:  Adding run object for partner:" & i_strPartnerId.Key, Nothing)
+                        Utility_LOG.Log("--------AUTODB:  Adding run object for partner:" & i_kvpPartner.Key, Nothing)
 
-                        Dim o_objRun As New RUN(i_strPartnerId.Key, i_strPartnerId.Value, "AUTODB")
+                        Dim o_objRun As New RUN(i_kvpPartner.Key, i_kvpPartner.Value, "AUTODB")
                         l_listADRUNS.Add(o_objRun)
 
                     Next
@@ -276,11 +276,11 @@ Public Class Worker
                 '---if ZETT checks OK on firstrun then continue
                 If FagTjener_Zett_TestOK Then
 
-                    For Each i_strPartnerId As KeyValuePair(Of String, List(Of String)) In Utility_CONFIG.ZETT_DISTINCT_PARTNERIDS
+                    For Each i_kvpPartner As KeyValuePair(Of String, List(Of String)) In Utility_CONFIG.ZETT_DISTINCT_PARTNERIDS
 
-                        Utility_LOG.Log("--------ZETT:  Adding run object for partner:" & i_strPartnerId.Key, Nothing)
+                        Utility_LOG.Log("--------ZETT:  Adding run object for partner:" & i_kvpPartner.Key, Nothing)
 
-                        Dim o_objRun As New RUN(i_strPartnerId.Key, i_strPartnerId.Value, "ZETT")
+                        Dim o_objRun As New RUN(i_kvpPartner.Key, i_kvpPartner.Value, "ZETT")
                         l_listADRUNS.Add(o_objRun)
 
                     Next

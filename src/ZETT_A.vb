@@ -41,7 +41,7 @@ Public Class ZETT_A
 
             ' The ZETT class for the vehicle's kind, Nothing for a kind ZETT does not take;
             ' stop and sold are sent for any kind.
-            Dim adType As String = CheckAdTypeAUTODB(nBilID)
+            Dim adType As String = CheckAdType(nBilID)
             Dim objZETT As Object = Nothing
             Select Case adType
                 Case "TYPE-CAR"
