@@ -1,7 +1,6 @@
 Imports System.Collections.specialized
 Imports System.Web
 Imports System.Xml.XPath
-Imports BradeNor.adServerService
 
 ''' <summary>
 ''' Plain holder for one car ad. Every scalar member is a String with no checks, so each value

@@ -168,7 +168,7 @@ Public Class AdProcessorSuper
             Try
                 ' The configured server URL is joined directly to "result/", while UploadFiles
                 ' inserts the "/" itself.
-                strReturn = m_objFTPClient.DownloadFile(CType(strResultFilePath & "\" & strResultFilename, String), _
+                strReturn = m_objFTPClient.DownloadFile(strResultFilePath & "\" & strResultFilename, _
                                                         m_strFTPServerURL & "result/" & strResultFilename)
                 ' Only FTP reply codes 226 and 227 count, and the local file must also exist.
                 ' Anything else, including an exception, sends every tracked ad back for

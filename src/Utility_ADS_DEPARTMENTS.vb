@@ -150,10 +150,9 @@ Public Module Utility_ADS_DEPARTMENTS
                     listAvdIds.Add(kvp.Key)
                     conf.Add(kvp.Value, listAvdIds)
                 Else
-                    Dim listAvdIds As New List(Of String)
                     ' The list taken from the dictionary is the same instance, so each partner
                     ' key ends up with one list holding all its departments.
-                    listAvdIds = conf(kvp.Value)
+                    Dim listAvdIds As List(Of String) = conf(kvp.Value)
                     listAvdIds.Add(kvp.Key)
                     conf.Remove(kvp.Value)
                     conf.Add(kvp.Value, listAvdIds)

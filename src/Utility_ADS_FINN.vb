@@ -62,7 +62,7 @@ Public Module Utility_ADS_FINN
     Private Sub DownloadStatusXMLForPartner(ByVal p_partner As String)
         ' Downloads to an NY_ name first. If no file appears, the previous
         ' EksisterendeFINNannonser file is kept and processed again.
-        Dim intResult As Integer = Utility_GENERAL.DoDownloadFile("http://www.finn.no/finn/import/statistics?partner=" & p_partner, Utility_CONFIG.UNC_PATH & "\WEBIntegrasjon\NY_" & p_partner & ".xml")
+        Utility_GENERAL.DoDownloadFile("http://www.finn.no/finn/import/statistics?partner=" & p_partner, Utility_CONFIG.UNC_PATH & "\WEBIntegrasjon\NY_" & p_partner & ".xml")
         If File.Exists(Utility_CONFIG.UNC_PATH & "\WEBIntegrasjon\NY_" & p_partner & ".xml") Then
             If File.Exists(Utility_CONFIG.UNC_PATH & "\WEBIntegrasjon\EksisterendeFINNannonser_" & p_partner & ".xml") Then
                 My.Computer.FileSystem.DeleteFile(Utility_CONFIG.UNC_PATH & "\WEBIntegrasjon\EksisterendeFINNannonser_" & p_partner & ".xml")

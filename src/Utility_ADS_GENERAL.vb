@@ -595,7 +595,6 @@ Public Module Utility_ADS_GENERAL
                                     Optional ByVal bShouldLog As Boolean = True) As String
 
         Dim l_strReturnValue As String = ""
-        Dim l_strDEBUG As String = ""
 
         Dim xdoc As XmlDocument = LEGAL_VALUES_XML
         Dim root As XmlElement = xdoc.DocumentElement
@@ -685,13 +684,9 @@ Public Module Utility_ADS_GENERAL
         l_strSQL = ""
 
         Dim l_strSqlToday As String
-        ' Builds the timestamp as year-month-day hour:minute with no seconds, and it is placed
-        ' inside # delimiters in the statements below.
-        l_strSqlToday = p_dtToday.Year.ToString & "-" & _
-                            AddZeroIfNeeded(p_dtToday.Month) & "-" & _
-                            AddZeroIfNeeded(p_dtToday.Day) & " " & _
-                            AddZeroIfNeeded(p_dtToday.Hour) & ":" & _
-                            AddZeroIfNeeded(p_dtToday.Minute)
+        ' The timestamp is year-month-day hour:minute with no seconds, and it is placed inside #
+        ' delimiters in the statements below.
+        l_strSqlToday = GetTSForSql(p_dtToday)
 
         ' Parsing first means the statements below only run when the id text is a valid integer.
         Try

@@ -73,7 +73,7 @@ Public Class Worker
             '----LOG STARTUP----------------------------------------------------------------------------------
             Utility_LOG.Log("", Nothing)
             Utility_LOG.Log("------------------------------------------------------------------------------------------------------------------------", Nothing)
-            Utility_LOG.Log(" Belvevo WebAdServer version 1.7.0 started successfully - MODUS: " & Utility_CONFIG.APPLICATION_MODUS, Nothing)
+            Utility_LOG.Log(" Belvevo WebAdServer version " & Utility_SERVICE.version & " started successfully - MODUS: " & Utility_CONFIG.APPLICATION_MODUS, Nothing)
             Utility_LOG.Log("------------------------------------------------------------------------------------------------------------------------", Nothing)
             Utility_LOG.Log("", Nothing)
 
@@ -87,9 +87,9 @@ Public Class Worker
             Utility_LOG.Log("--------WORKER - DO STARTUP TASKS", Nothing)
 
             Utility_LOG.Log("--------WORKER - UpdateServiceVersionInConfigDB", Nothing)
-            ' Writes only when the stored value differs. The literal must match the version in the
-            ' startup log line.
-            If Utility_CONFIG.CONFIG("COMMON.CURRENT_TWS_VERSION") <> "1.7.0" Then
+            ' Writes only when the stored value differs. The literal in the SQL must match
+            ' Utility_SERVICE.version.
+            If Utility_CONFIG.CONFIG("COMMON.CURRENT_TWS_VERSION") <> Utility_SERVICE.version Then
                 Utility_DATABASE.RunNCSql("UPDATE WebAdConfig SET Verdi='1.7.0' WHERE Gjelder='COMMON' and Navn='CURRENT_TWS_VERSION'")
             End If
 
@@ -127,7 +127,6 @@ Public Class Worker
 
             '----DO - Send startup message to Belvevo-NOTIFYBelvevo----------------------------------------------------------------------------------
             Utility_LOG.Log("--------WORKER - Send startup info to Belvevo-NOTIFYBelvevo", Nothing)
-            Dim i_dtmStartup As DateTime = DateTime.Now
             Utility_NOTIFY.NOTIFYBelvevoMain(System.Reflection.MethodBase.GetCurrentMethod().Name.ToString, "Service started MODUS: " & Utility_CONFIG.APPLICATION_MODUS)
 
             Utility_LOG.Log("--------WORKER - RunEternalLoop", Nothing)
@@ -137,7 +136,7 @@ Public Class Worker
 
 
         Catch ex As Threading.ThreadAbortException
-            Utility_LOG.Log("--------UTILITY - Thread stopped version 1.7.0", Nothing)
+            Utility_LOG.Log("--------UTILITY - Thread stopped version " & Utility_SERVICE.version, Nothing)
 
         Catch ex As Exception
 
